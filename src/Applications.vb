@@ -196,7 +196,7 @@ Public Class Applications
 
         Dim tbl As Object = LoadTable(Sql)
         tbl.PrimaryKey = New DataColumn() {tbl.Columns(0)}
-        If Parent.Config.ForceLormevan22 Then
+        If Parent.Config.ForcePigmatic22 Then
             Dim row As DataRow = tbl.Rows.Find("PIG")
             If Not row Is Nothing Then
                 'zmeni version PIG na 2022
@@ -1927,7 +1927,7 @@ Public Class Applications
         Parent.Log.WriteLine("shrink", ILogWriter.LineStyle.Proggress, -1, False, False)
         With Parent.Config.SqlCommand
             Try
-                d = Timer()
+                d = DateAndTime.Timer()
                 .Connection.Open()
                 .CommandTimeout = 2 * Parent.Config.SqlTimeOut
                 .Connection.ChangeDatabase("Master")
@@ -1935,7 +1935,7 @@ Public Class Applications
                 .CommandTimeout = 300
                 .ExecuteNonQuery()
                 .Connection.Close()
-                d = Timer() - d
+                d = DateAndTime.Timer() - d
                 Parent.Log.WriteLine("shrink" & vbTab & "OK (" & Format(d, "0.0") & " s)", ILogWriter.LineStyle.Proggress, -2, True, False)
             Catch ex As Exception
                 Parent.Log.WriteLine(ex.Message, ILogWriter.LineStyle.Err, -1, False, False)
@@ -1948,14 +1948,14 @@ Public Class Applications
         Parent.Log.WriteLine("reindexace", ILogWriter.LineStyle.Proggress, -1, False, False)
         With Parent.Config.SqlCommand
             Try
-                d = Timer()
+                d = DateAndTime.Timer()
                 .Connection.Open()
                 .CommandTimeout = 2 * Parent.Config.SqlTimeOut
                 .Connection.ChangeDatabase(dbname)
                 .CommandText = "EXEC spReindex"
                 .ExecuteNonQuery()
                 .Connection.Close()
-                d = Timer() - d
+                d = DateAndTime.Timer() - d
                 Parent.Log.WriteLine("reindexace" & vbTab & "OK (" & Format(d, "0.0") & " s)", ILogWriter.LineStyle.Proggress, -2, True, False)
             Catch ex As Exception
                 Parent.Log.WriteLine(ex.Message, ILogWriter.LineStyle.Err, -1, False, False)
@@ -1994,9 +1994,9 @@ Public Class Applications
             TmpCommand.CommandTimeout = 300
             TmpCommand.Connection.FireInfoMessageEventOnUserErrors = True
             con = TmpCommand.Connection
-            d = Timer()
+            d = DateAndTime.Timer()
             TmpCommand.ExecuteNonQuery()
-            d = Timer() - d
+            d = DateAndTime.Timer() - d
             Parent.Log.WriteLine(vbTab & "OK", ILogWriter.LineStyle.Description, a, False, False)
             BackupCompleteTempPath = System.IO.Path.Combine(ExternalPath, "Backup.bak")
 
@@ -2114,7 +2114,7 @@ Public Class Applications
 
         Parent.Log.WriteLine(My.Resources.Resource.LogUncompressingBackupFile, ILogWriter.LineStyle.Description, -1, False, False)
 
-        Dim d As Double = Timer()
+        Dim d As Double = DateAndTime.Timer()
 
         Dim BackupName As String = "Backup.bak"
         BackupPhysicalName = System.IO.Path.Combine(ExternalPath, BackupName)
@@ -2124,7 +2124,7 @@ Public Class Applications
         'za predpokladu, ze v zipu obsahuje jen jednu souboru
         Expand.ExtractZip(ZipPath, ExternalPath, FastZip.Overwrite.Always, Nothing, Nothing, Nothing, True)
 
-        d = Timer() - d
+        d = DateAndTime.Timer() - d
 
         If Not File.Exists(BackupPhysicalName) Then
             Parent.Log.WriteLine(My.Resources.Resource.LogBackupFileNotFound, ILogWriter.LineStyle.Err, -1, False, False)
@@ -2215,7 +2215,7 @@ Public Class Applications
         End If
 
 
-        d = Timer()
+        d = DateAndTime.Timer()
 
         'set single_user
         Dim NewSql1 As String = String.Format("ALTER DATABASE [{0}] SET SINGLE_USER WITH ROLLBACK IMMEDIATE", DbName)
@@ -2250,7 +2250,7 @@ Public Class Applications
                 Parent.Log.WriteLine("", ILogWriter.LineStyle.Description, -1, False, False)
                 .ExecuteNonQuery()
 
-                d = Timer() - d
+                d = DateAndTime.Timer() - d
                 File.Delete(BackupPhysicalName)
                 Parent.Log.WriteLine(My.Resources.Resource.LogCompleted & vbTab & Format(d, "0.0 s"), ILogWriter.LineStyle.Proggress, -2, True, False)
             Catch ex As Exception

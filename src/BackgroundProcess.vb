@@ -1,4 +1,3 @@
-Imports BridaTia.ILogWriter
 Imports System.ComponentModel
 
 Public MustInherit Class BackgroundProcess

@@ -47,7 +47,7 @@ Public Class Computers
     Public Overrides Function OnAction(ByVal Action As Plugin.ActionTypes, ByVal Tag As String) As Boolean
 
         Select Case Action
-            Case Plugin.ActionTypes.ToolbarClick
+            Case Plugin.ActionTypes.StripButtonClick
                 Select Case Tag
 
                     Case "add"

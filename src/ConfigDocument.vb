@@ -91,7 +91,7 @@ Public Class ConfigDocument
   End Sub
 
 
-  Default Property Value(ByVal element As String, ByVal attribute As String) As String
+  Default Property Item(ByVal element As String, ByVal attribute As String) As String
     Get
       ' Any missing element or attribute makes the getter return Nothing.
       On Error Resume Next

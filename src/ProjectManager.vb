@@ -1137,12 +1137,12 @@ Public Class ProjectManager
 
         Dim LogIndex As Integer = Parent.Log.WriteLine("Loading file list:" & vbTab, ILogWriter.LineStyle.Title)
         Dim ProgressPos As Integer = Parent.Log.WriteLine("connecting server" & vbTab, ILogWriter.LineStyle.Proggress)
-        Dim StartTime As Double = Timer
+        Dim StartTime As Double = DateAndTime.Timer
         ' Replaces the whole snapshot. Every view and the synchronisation read pFiles rather
         ' than the server.
         pFiles = ProjectService.GetFiles(pCurrentApp, pCurrentVer, pCurrentBuild)
 
-        StartTime = Timer() - StartTime
+        StartTime = DateAndTime.Timer() - StartTime
         Parent.Log.WriteLine(Format(StartTime, "0.0 s"), ILogWriter.LineStyle.Proggress, ProgressPos)
 
         Parent.Log.WriteLine("reading " & pFiles.SelectNodes("/Templates/Template").Count & " templates" & vbTab & "OK", ILogWriter.LineStyle.Proggress, -1)
@@ -1444,7 +1444,7 @@ Public Class ProjectManager
             Dim LocalPos As Integer = 0
             Dim FilePos As Integer = 0
             Dim ErrPos As Integer = 0
-            Dim StartTime As Double = Timer
+            Dim StartTime As Double = DateAndTime.Timer
 
             pRedundantFiles = New List(Of IO.FileInfo)
 
@@ -1601,7 +1601,7 @@ Public Class ProjectManager
 
             ' Elapsed time is taken before the deletion prompt, so waiting for the user is not
             ' counted.
-            StartTime = Timer() - StartTime
+            StartTime = DateAndTime.Timer() - StartTime
 
             'Delete redundant files
             If pRedundantFiles.Count > 0 Then
@@ -1646,7 +1646,7 @@ Public Class ProjectManager
     Private Function UpdateFile(State As String, Folder As String, File As String, Target As String) As Integer
 
         Dim ProggresPos As Integer = Parent.Log.WriteLine(Target & vbTab, ILogWriter.LineStyle.Proggress)
-        Dim StartTime As Double = Timer
+        Dim StartTime As Double = DateAndTime.Timer
         Dim aResult As Integer = 0
 
         Dim D As Object = "http://" & Parent.Config.WebServer & "/files"
@@ -1655,8 +1655,8 @@ Public Class ProjectManager
             Case "Old", "Missing"
                 Parent.Log.WriteLine("downloading", ILogWriter.LineStyle.Proggress, ProggresPos, True)
                 Try
-                    Tools.DownloadFile(D, Folder, File, Target)
-                    StartTime = Timer() - StartTime
+                    Tools.DownloadFile(D, Folder, File, Target, Nothing, False)
+                    StartTime = DateAndTime.Timer() - StartTime
                     Parent.Log.WriteLine(StartTime.ToString("downloaded (0.0 s.)"), ILogWriter.LineStyle.Description, ProggresPos, True)
                     aResult = 1
                 Catch ex As Exception
@@ -2277,7 +2277,7 @@ Public Class ProjectManager
             aFile.WriteLine()
 
             Dim FlPos As Integer = 0
-            Dim StartTime As Double = Timer
+            Dim StartTime As Double = DateAndTime.Timer
 
             For Each aPath As String In aFolders
                 If Directory.Exists(aPath) Then
@@ -2287,7 +2287,7 @@ Public Class ProjectManager
 
             aFile.WriteLine("--done")
             aFile.Close()
-            StartTime = Timer() - StartTime
+            StartTime = DateAndTime.Timer() - StartTime
 
             Dim aFI As New IO.FileInfo(sFile)
             Parent.Log.WriteLine("", ILogWriter.LineStyle.Description)

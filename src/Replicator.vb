@@ -91,14 +91,14 @@ Public Class Replicator
                 Progress("Shrink", ILogWriter.LineStyle.Proggress)
                 With pConfig.SqlCommand
                     Try
-                        Dim StartTime As Double = Timer
+                        Dim StartTime As Double = DateAndTime.Timer
                         .Connection.Open()
                         .CommandTimeout = pConfig.SqlTimeOut * 2
                         .Connection.ChangeDatabase("Master")
                         .CommandText = String.Format("DBCC SHRINKDATABASE ({0}, 10)", DbPhysicalName)
                         .ExecuteNonQuery()
                         .Connection.Close()
-                        StartTime = Timer - StartTime
+                        StartTime = DateAndTime.Timer - StartTime
                         Progress("Shrink" & vbTab & "OK (" & Format(StartTime, "0.0") & " s)", ILogWriter.LineStyle.Proggress, -2)
                     Catch ex As Exception
                         Progress(ex.Message, ILogWriter.LineStyle.Err)
@@ -108,14 +108,14 @@ Public Class Replicator
                 Progress("Reindex", ILogWriter.LineStyle.Proggress)
                 With pConfig.SqlCommand
                     Try
-                        Dim StartTime As Double = Timer
+                        Dim StartTime As Double = DateAndTime.Timer
                         .Connection.Open()
                         .CommandTimeout = pConfig.SqlTimeOut * 2
                         .Connection.ChangeDatabase(DbPhysicalName)
                         .CommandText = "EXEC spReindex"
                         .ExecuteNonQuery()
                         .Connection.Close()
-                        StartTime = Timer - StartTime
+                        StartTime = DateAndTime.Timer - StartTime
                         Progress("Reindex" & vbTab & "OK (" & Format(StartTime, "0.0") & " s)", ILogWriter.LineStyle.Proggress, -2)
                     Catch ex As Exception
                         Progress(ex.Message, ILogWriter.LineStyle.Err)
@@ -303,7 +303,7 @@ Public Class Replicator
             Progress(String.Format(My.Resources.Resource.LogProcessingRows, vbTab, RowCounter, RowsCount), ILogWriter.LineStyle.Proggress)
             Dim SB As New Text.StringBuilder
             Dim Elapsed As Double, StartTime As Double
-            StartTime = Timer
+            StartTime = DateAndTime.Timer
 
             While mReader.Peek >= 0
                 RowCounter += 1
@@ -361,7 +361,7 @@ Public Class Replicator
                         Command.ExecuteNonQuery()
                         Command.CommandText = ""
                     End If
-                    Elapsed = Timer - StartTime
+                    Elapsed = DateAndTime.Timer - StartTime
                     Progress(String.Format(My.Resources.Resource.LogProcessingRows, vbTab, RowCounter, RowsCount & Elapsed.ToString("  (0.0 s)")), ILogWriter.LineStyle.Proggress, -2)
 
                     SB = New Text.StringBuilder

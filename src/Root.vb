@@ -72,7 +72,7 @@ Public Class Root : Inherits Plugin
     ''' </summary>
     Public Overrides Function OnAction(ByVal Action As ActionTypes, ByVal Tag As String) As Boolean
         Select Case Action
-            Case ActionTypes.Click
+            Case ActionTypes.StripButtonClick
                 Select Case Tag
                     ' End stops the process at once, so the Return after it is never reached.
                     Case "!exit" : End : Return True

@@ -35,7 +35,7 @@ Public Class Users
 
     Public Overrides Function OnAction(ByVal Action As ActionTypes, ByVal Tag As String) As Boolean
         Select Case Action
-            Case ActionTypes.Click
+            Case ActionTypes.StripButtonClick
                 Select Case Tag
                     Case "add"
                         If AddUser() Then Load()
