@@ -55,7 +55,7 @@ Public Class frmSQLSetup
         End Try
     End Sub
 
-    Private Function ConnectionString() As String
+    Protected Function ConnectionString() As String
         Dim builder As New SqlConnectionStringBuilder()
         builder.DataSource = txtSQLServer.Text
         If rbtIntegrated.Checked Then
