@@ -16,9 +16,9 @@ Partial Class frmInstallWizard
         '
         'Label11
         '
-        Me.Label11.Location = New System.Drawing.Point(16, 200)
+        Me.Label11.Location = New System.Drawing.Point(16, 136)
         Me.Label11.Name = "Label11"
-        Me.Label11.Size = New System.Drawing.Size(64, 16)
+        Me.Label11.Size = New System.Drawing.Size(60, 16)
         Me.Label11.TabIndex = 4
         Me.Label11.Text = "Databáze"
         '
@@ -26,14 +26,13 @@ Partial Class frmInstallWizard
         '
         Me.txtDatabase.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
                     Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.txtDatabase.Location = New System.Drawing.Point(88, 200)
+        Me.txtDatabase.Location = New System.Drawing.Point(80, 134)
         Me.txtDatabase.Name = "txtDatabase"
-        Me.txtDatabase.Size = New System.Drawing.Size(176, 20)
+        Me.txtDatabase.Size = New System.Drawing.Size(104, 20)
         Me.txtDatabase.TabIndex = 0
         '
         'frmInstallWizard
         '
-        Me.ClientSize = New System.Drawing.Size(296, 275)
         Me.GroupBox2.Controls.Add(Me.Label11)
         Me.GroupBox2.Controls.Add(Me.txtDatabase)
         Me.Name = "frmInstallWizard"
