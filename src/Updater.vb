@@ -57,8 +57,7 @@ Public Class Updater
         Dim Count As Integer = 0
         Progress(Title, ILogWriter.LineStyle.Title)
         If Not Directory.Exists(Root) Then
-            Progress(MissingRoot & " " & Root, ILogWriter.LineStyle.Err)
-            pErrors += 1
+            Failure(MissingRoot & " " & Root)
             Return 0
         End If
         For Each Node As XmlNode In XmlDoc.SelectNodes(XPath)
@@ -73,8 +72,7 @@ Public Class Updater
                 If Exists Then pUpdated += 1 Else pNew += 1
                 Count += 1
             Catch ex As Exception
-                Progress(ex.Message, ILogWriter.LineStyle.Err)
-                pErrors += 1
+                Failure(ex.Message)
             End Try
         Next
         Return Count
@@ -117,8 +115,7 @@ Public Class Updater
                     Tools.ExecuteBatch(pConfig.SqlConnection, Script, FileName)
                     Progress(Msg & vbTab & My.Resources.Resource.LogCompleted, ILogWriter.LineStyle.Proggress, -2)
                 Catch ex As Exception
-                    Progress(ex.Message, ILogWriter.LineStyle.Err)
-                    pErrors += 1
+                    Failure(ex.Message)
                     Failed = True
                     Exit For
                 End Try
@@ -129,8 +126,7 @@ Public Class Updater
                 Progress(FileName & vbTab & Version, ILogWriter.LineStyle.Description)
                 Count += 1
             Catch ex As Exception
-                Progress(ex.Message, ILogWriter.LineStyle.Err)
-                pErrors += 1
+                Failure(ex.Message)
             End Try
         Next
         Return Count
@@ -164,8 +160,7 @@ Public Class Updater
                     .Connection.Close()
                 End With
             Catch ex As Exception
-                Progress(ex.Message, ILogWriter.LineStyle.Err)
-                pErrors += 1
+                Failure(ex.Message)
             End Try
         Next
     End Sub
@@ -204,6 +199,11 @@ Public Class Updater
                 .Connection.Close()
             End Try
         End With
+    End Sub
+
+    Private Sub Failure(ByVal Text As String)
+        Progress(Text, ILogWriter.LineStyle.Err)
+        pErrors += 1
     End Sub
 
     Private Shared Function VersionName(ByVal Schema As String) As String
