@@ -211,6 +211,7 @@ End Sub
 
  Public Sub SaveContact()
    Dim pProject As New Dalroria.ProjectServiceWse
+   pProject.Url = "http://" & WebServer & "/Xml/ProjectService.asmx"
    Dim tok As New UsernameToken("<service-user>", "<service-password>", PasswordOption.SendHashed)
    pProject.SetClientCredential(Of UsernameToken)(tok)
    ' UsernameOverTransportAssertion relies on the transport for protection, and SendHashed sends
@@ -278,7 +279,7 @@ End Sub
 
  <LocalizedCategory(1), LocalizedDisplayName(1, 1), LocalizedDescription(1, 1)> Public ReadOnly Property WebServer() As String
    Get
-     Return "service.example"
+     Return If(Doc.Item("General", "WebServer"), "service.example")
    End Get
  End Property
 
