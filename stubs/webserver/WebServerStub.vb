@@ -173,7 +173,7 @@ Module WebServerStub
 
     ''' <summary>Operation 1/3 sets/clears the beta flag, 2/4 the final flag.</summary>
     Sub Flag(ByVal E As XElement, ByVal Operation As Integer, ByVal Value As String)
-        E.SetAttributeValue(IIf(Operation Mod 2 = 1, "BetaFlag", "FinalFlag"), IIf(Operation > 2, "0", If(Value, "0")))
+        E.SetAttributeValue(If(Operation Mod 2 = 1, "BetaFlag", "FinalFlag"), If(Operation > 2, "0", If(Value, "0")))
     End Sub
 
     Function Part(ByVal Uid As String) As String
