@@ -204,14 +204,16 @@ Module WebServerStub
         Dim Op As String = C.Name.LocalName
         Dim St As XDocument = State()
         Dim Result As XElement = Nothing
-        Dim Echo As XElement = C.Elements.FirstOrDefault
+        Dim Arg As XElement = C.Elements.FirstOrDefault
+        Dim Echo As XElement = If(Op.StartsWith("New") OrElse Op.EndsWith("Upload"), Arg, Nothing)
         Select Case Op
             Case "GetProjects"
                 Result = <Projects><%= From A In St.Root.<Application> Select <Application><%= A.Attributes %><%= From P In A.<Version> Select <Version><%= P.Attributes %></Version> %></Application> %></Projects>
             Case "GetFiles"
-                Result = New XElement("Project", From S In Project(St, C).Elements Select New XElement(S.Name, From E In S.Elements Select New XElement(E.Name, E.Attributes)))
+                Dim P As XElement = Project(St, C)
+                Result = New XElement("Project", From S In {"Templates", "Scripts", "Files", "Databases"} Select New XElement(S, From E In P.Elements(S).Elements Select New XElement(E.Name, E.Attributes)))
             Case "CheckFiles", "UnCheckFiles", "RemoveFiles", "FlagFiles"
-                For Each Uid As XElement In Echo.Elements
+                For Each Uid As XElement In Arg.Elements
                     For Each E As XElement In ByAttr(St, "FileUID", Uid.Value)
                         Select Case Op
                             Case "CheckFiles"
@@ -231,26 +233,23 @@ Module WebServerStub
                         End Select
                     Next
                 Next
-                Echo = Nothing
             Case "ChangeFlags"
                 Dim P As Integer = CInt(V(C, "Parameter"))
                 For Each E As XElement In Entries(Project(St, C))
                     Flag(E, CInt(V(C, "Command")), If(P = 3, E.@BetaBuild, If(P = 4, E.@FinalBuild, If(P >= 10, E.<Rev>.LastOrDefault(Function(X) X.@Builds.Split(" "c).Contains(CStr(P - 10)))?.@Build, E.@Actual))))
                 Next
-                Echo = Nothing
             Case "CreateBuild"
                 Dim P As XElement = Project(St, C)
                 Dim Kind As String = IIf(V(C, "IsBeta") = "true", "Beta", "Final")
                 Dim N As Integer = Math.Max(Val(P.@LatestBeta), Val(P.@LatestFinal)) + 1
                 P.SetAttributeValue("Latest" & Kind, N)
                 For Each E As XElement In Entries(P)
-                    For Each X As XElement In E.<Rev>.Where(Function(Y) Y.@Build = E.Attribute(Kind & "Flag").Value)
+                    For Each X As XElement In E.<Rev>.Where(Function(Y) Y.@Build = E.Attribute(Kind & "Flag")?.Value)
                         E.SetAttributeValue(Kind & "Build", X.@Build)
                         X.SetAttributeValue("Is" & Kind, "1")
                         X.@Builds = Trim(X.@Builds & " " & N)
                     Next
                 Next
-                Echo = Nothing
             Case "NewTemplates", "NewScripts", "NewFiles"
                 For Each I As XElement In Echo.Elements
                     Dim E As XElement
@@ -287,7 +286,6 @@ Module WebServerStub
                 Using S As New FileStream(Part(V(C, "UID")), FileMode.Append)
                     S.Write(B, 0, B.Length)
                 End Using
-                Echo = Nothing
             Case "ConfirmUpload"
                 Dim Uid As String = V(Echo, "FileUID")
                 Dim E As XElement = ByAttr(St, "FileNameUID", V(Echo, "FileNameUID")).First
@@ -318,7 +316,6 @@ Module WebServerStub
                 Doc.Root.Elements.Where(Function(X) X.@Id = V(C, "Id")).Remove()
                 Doc.Root.Add(<Contact Id=<%= V(C, "Id") %> Name=<%= V(C, "Name") %> Phone=<%= V(C, "Phone") %> Email=<%= V(C, "Email") %> ContactConsent=<%= V(C, "ContactConsent") %> Date=<%= Now.ToString(DateFmt) %>/>)
                 Doc.Save(F)
-                Echo = Nothing
             Case Else
                 Throw New Exception("Unknown operation " & Op)
         End Select
