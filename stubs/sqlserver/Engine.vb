@@ -898,6 +898,7 @@ Public Class Engine
       End Select
     Catch ex As Exception When TypeOf ex Is SqlError OrElse TypeOf ex Is SqliteException OrElse TypeOf ex Is InvalidCastException OrElse TypeOf ex Is FormatException OrElse TypeOf ex Is ArgumentException OrElse TypeOf ex Is IOException OrElse TypeOf ex Is UnauthorizedAccessException
       Dim num = If(TypeOf ex Is SqlError, CType(ex, SqlError).Number, 50000)
+      If Environment.GetEnvironmentVariable("STUBTRACE") <> "" Then Console.Error.WriteLine(ex.ToString())
       Out.Message(False, num, 16, If(TypeOf ex Is SqliteException, ex.Message.Replace(vbCrLf, " ").Replace(vbLf, " "), ex.Message))
       status = 2
     End Try

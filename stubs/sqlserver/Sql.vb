@@ -149,7 +149,7 @@ Public Module Sql
         cases -= 1
       ElseIf depth = 0 AndAlso cases = 0 AndAlso Starts.Contains(u) AndAlso first <> "EXEC-ARGS" Then
         Dim nx = If(i + 1 < t.Count, t(i + 1).Up, "")
-        Dim cont = prev = "ON" OrElse (r.Count > 1 AndAlso r(r.Count - 2).Up = "ON") OrElse
+        Dim cont = (prev = "ON" AndAlso (u = "DELETE" OrElse u = "UPDATE")) OrElse (u = "SET" AndAlso r.Count > 1 AndAlso r(r.Count - 2).Up = "ON") OrElse
           (u = "SELECT" AndAlso (prev = "UNION" OrElse prev = "ALL" OrElse prev = "EXCEPT" OrElse prev = "INTERSECT" OrElse prev = "FOR" OrElse (first = "INSERT" AndAlso Not sawSelect))) OrElse
           (u = "SET" AndAlso ((first = "UPDATE" AndAlso Not sawSet) OrElse first = "ALTER")) OrElse
           (first = "INSERT" AndAlso (u = "EXEC" OrElse u = "EXECUTE") AndAlso Not sawSelect) OrElse
@@ -213,7 +213,8 @@ Public Module Sql
       End If
       i += 1
     End While
-    For i = 0 To t.Count - 1
+    For i = 0 To Integer.MaxValue - 1
+      If i >= t.Count Then Exit For
       Dim u = t(i).Up, nx = If(i + 1 < t.Count, t(i + 1), New Tok("P"c, ""))
       If t(i).Kind = "V"c AndAlso t(i).Text.StartsWith("@@") Then
         Select Case t(i).Text.ToUpperInvariant()
@@ -251,7 +252,8 @@ Public Module Sql
       End Select
     Next
     ' CAST(x AS type): the type to SQLite's affinity names
-    For i = 0 To t.Count - 1
+    For i = 0 To Integer.MaxValue - 1
+      If i >= t.Count Then Exit For
       If t(i).Up = "CAST" AndAlso i + 1 < t.Count AndAlso t(i + 1).Is("(") Then
         Dim e = Close(t, i + 1), a = e
         While Not t(a).Is("AS") OrElse Close(t, i + 1) <> e : a -= 1 : End While
