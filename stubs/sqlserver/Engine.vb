@@ -433,7 +433,9 @@ Public Class Engine
     r.Add(New Tok("W"c, c(1).Text))
     If i < c.Count AndAlso c(i).Is("(") Then
       Dim e = Close(c, i)
-      If Not c(i + 1).Text.ToLowerInvariant() = "max" Then r.AddRange(c.GetRange(i, e - i + 1))
+      ' a computed column (name AS (expr)) joins its texts with ||: SQLite lets no function of ours into it
+      If ty = "as" Then r.AddRange(c.GetRange(i, e - i + 1).Select(Function(x) If(x.Is("+"), New Tok("P"c, "||"), x)))
+      If ty <> "as" AndAlso c(i + 1).Text.ToLowerInvariant() <> "max" Then r.AddRange(c.GetRange(i, e - i + 1))
       i = e + 1
     End If
     If ty.Contains("char") OrElse ty.Contains("text") OrElse ty = "sysname" Then r.AddRange(Lex("COLLATE NOCASE"))
