@@ -469,10 +469,10 @@ Public Class Engine
       Dim f = Arg(t, k)
       items.Add(t.GetRange(k, f - k)) : k = f + 1
     End While
-    Dim identity = False, seed = 1L, out As New List(Of Tok)
+    Dim identity = False, seed = 1L, defs As New List(Of Tok)
     For Each it In items
       If it(0).Is("CONSTRAINT", "PRIMARY", "UNIQUE", "FOREIGN", "CHECK") Then Continue For
-      out.Add(New Tok("P"c, ",")) : out.AddRange(ColumnDef(it, identity, seed))
+      defs.Add(New Tok("P"c, ",")) : defs.AddRange(ColumnDef(it, identity, seed))
     Next
     For Each it In items
       If Not it(0).Is("CONSTRAINT", "PRIMARY", "UNIQUE", "FOREIGN", "CHECK") Then Continue For
@@ -481,11 +481,11 @@ Public Class Engine
       If p >= 0 AndAlso identity Then c(p) = New Tok("W"c, "UNIQUE") : c.RemoveAt(p + 1)
       Dim w = c.FindIndex(Function(x) x.Is("WITH"))
       If w > 0 Then c.RemoveRange(w, Close(c, w + 1) - w + 1)
-      out.Add(New Tok("P"c, ",")) : out.AddRange(c)
+      defs.Add(New Tok("P"c, ",")) : defs.AddRange(c)
     Next
-    out(0) = New Tok("P"c, "(") : out.Add(New Tok("P"c, ")"))
-    out.InsertRange(0, t.GetRange(0, i))
-    Run(Conn, Translate(out, Schemas))
+    defs(0) = New Tok("P"c, "(") : defs.Add(New Tok("P"c, ")"))
+    defs.InsertRange(0, t.GetRange(0, i))
+    Run(Conn, Translate(defs, Schemas))
     If seed <> 1 Then Run(Conn, "INSERT INTO sqlite_sequence(name, seq) VALUES(@p, @p1)", Translate(t.GetRange(2, i - 2), Schemas).Trim(""""c), seed - 1)
   End Sub
 
@@ -831,17 +831,17 @@ Public Class Engine
   Function LoginRequest(msg As Byte()) As Boolean
     Dim p As New PayloadReader(msg)
     Out.PacketSize = Math.Max(512, Math.Min(32767, BitConverter.ToInt32(msg, 8)))
-    Dim user = p.LoginField(40), pwd = p.LoginField(44, True), db = p.LoginField(68)
+    Dim user = p.LoginField(40), pwd = p.LoginField(44, True), want = p.LoginField(68)
     If user <> Login OrElse pwd <> Password Then
       Out.Message(False, 18456, 14, "Login failed for user '" & user & "'.") : Out.Done(&HFD, 2, 0, 0) : Out.Flush()
       Return False
     End If
-    If db = "" Then db = "master"
-    If Not Catalog.ContainsKey(db) Then
-      Out.Message(False, 4060, 11, "Cannot open database """ & db & """ requested by the login. The login failed.") : Out.Done(&HFD, 2, 0, 0) : Out.Flush()
+    If want = "" Then want = "master"
+    If Not Catalog.ContainsKey(want) Then
+      Out.Message(False, 4060, 11, "Cannot open database """ & want & """ requested by the login. The login failed.") : Out.Done(&HFD, 2, 0, 0) : Out.Flush()
       Return False
     End If
-    LoginDb = Catalog(db).Name : Db = LoginDb
+    LoginDb = Catalog(want).Name : Db = LoginDb
     Out.EnvChange(1, Db, "master")
     Out.EnvBytes(7, Tds.Collation, New Byte() {})
     Out.LoginAck()

@@ -44,6 +44,9 @@ End Class
 Public Module Sql
   Public ReadOnly Starts As New HashSet(Of String)(Split("SELECT INSERT UPDATE DELETE CREATE ALTER DROP EXEC EXECUTE DECLARE SET PRINT IF BEGIN END RETURN WHILE ELSE TRUNCATE USE BACKUP RESTORE DBCC RAISERROR COMMIT ROLLBACK BREAK CONTINUE"))
 
+  ' Words SQLite reserves that T-SQL lets name a column
+  ReadOnly SqliteWords As New HashSet(Of String)(Split("LIMIT OFFSET GLOB REGEXP NOTNULL INDEXED RETURNING NOTHING VACUUM PRAGMA ATTACH DETACH"))
+
   Function Lex(s As String) As List(Of Tok)
     Dim r As New List(Of Tok), i = 0
     While i < s.Length
@@ -216,6 +219,7 @@ Public Module Sql
     For i = 0 To Integer.MaxValue - 1
       If i >= t.Count Then Exit For
       Dim u = t(i).Up, nx = If(i + 1 < t.Count, t(i + 1), New Tok("P"c, ""))
+      If SqliteWords.Contains(u) Then t(i) = New Tok("Q"c, t(i).Text) : Continue For
       If t(i).Kind = "V"c AndAlso t(i).Text.StartsWith("@@") Then
         Select Case t(i).Text.ToUpperInvariant()
           Case "@@IDENTITY" : t(i) = New Tok("W"c, "last_insert_rowid()")
