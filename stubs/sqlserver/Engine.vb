@@ -617,6 +617,9 @@ Public Class Engine
         SaveDb(d, True) : Return 0
       Case "sp_depends" : Depends(Str(ArgsOf(pos, named, "@objname")(0))) : Return 0
       Case "tsqlt.run" : TestRun(Str(ArgsOf(pos, named, "@testname")(0))) : Return 0
+      Case "tsqlt.newtestclass"
+        Dim cls = Str(ArgsOf(pos, named, "@classname")(0))
+        Run(Conn, "INSERT OR IGNORE INTO __schemas VALUES(@p)", cls) : Schemas.Add(cls.ToLowerInvariant()) : Return 0
       Case "tsqlt.fail" : Throw New SqlError(Str(ArgsOf(pos, named, "@message0")(0)))
       Case "tsqlt.assertequals"
         Dim p = ArgsOf(pos, named, "@expected", "@actual", "@message")
@@ -900,7 +903,6 @@ Public Class Engine
       End Select
     Catch ex As Exception When TypeOf ex Is SqlError OrElse TypeOf ex Is SqliteException OrElse TypeOf ex Is InvalidCastException OrElse TypeOf ex Is FormatException OrElse TypeOf ex Is ArgumentException OrElse TypeOf ex Is IOException OrElse TypeOf ex Is UnauthorizedAccessException
       Dim num = If(TypeOf ex Is SqlError, CType(ex, SqlError).Number, 50000)
-      If Environment.GetEnvironmentVariable("STUBTRACE") <> "" Then Console.Error.WriteLine(ex.ToString())
       Out.Message(False, num, 16, If(TypeOf ex Is SqliteException, ex.Message.Replace(vbCrLf, " ").Replace(vbLf, " "), ex.Message))
       status = 2
     End Try
