@@ -1,0 +1,6 @@
+Public Class frmLogin
+
+    Private Sub frmLogin_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+        WindowHelper.SetCorners(Me)
+    End Sub
+End Class
