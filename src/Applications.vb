@@ -1257,7 +1257,7 @@ Public Class Applications
             doc.XmlResolver = Nothing
             doc.Load(url)
             Parent.Log.WriteLine(tmp & vbTab & My.Resources.Resource.LogCompleted, ILogWriter.LineStyle.Proggress, -2, True, False)
-            Err = doc.DocumentElement.Attributes.Item("Err").Value
+            Err = doc.DocumentElement.Attributes("Err").Value
 
             If Err <> "" Then
                 Parent.Log.WriteLine(Err, ILogWriter.LineStyle.Err, -1, False, False)
@@ -1478,7 +1478,7 @@ Public Class Applications
             Parent.Log.WriteLine(My.Resources.Resource.LogSavaBatchesList, ILogWriter.LineStyle.Description, -1, False, False)
 
             root = SiteDoc.DocumentElement()
-            Err = root.Attributes.Item("Err").Value
+            Err = root.Attributes("Err").Value
 
             If Err <> "" Then
                 Parent.Log.WriteLine(Err, ILogWriter.LineStyle.Err, -1, False, False)

@@ -95,7 +95,7 @@ Public Class ConfigDocument
     Get
       ' Any missing element or attribute makes the getter return Nothing.
       On Error Resume Next
-      Return _pCfgDoc.DocumentElement.SelectSingleNode(element).Attributes.Item(attribute).Value
+      Return _pCfgDoc.DocumentElement.SelectSingleNode(element).Attributes(attribute).Value
     End Get
     Set(ByVal vNewValue As String)
       ' The element is used both as an XPath query and as a new element name, so it should be a
@@ -111,7 +111,7 @@ Public Class ConfigDocument
         e = _pCfgDoc.CreateElement(element)
         root.AppendChild(e)
       End If
-      x = e.Attributes.Item(attribute)
+      x = e.Attributes(attribute)
       If x Is Nothing Then
         x = _pCfgDoc.CreateAttribute(attribute)
         e.Attributes.Append(x)

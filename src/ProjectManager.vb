@@ -2175,25 +2175,25 @@ Public Class ProjectManager
         D.Load("http://" & Parent.Config.WebServer & "/Xml/FileHistory.aspx?FileNameUID=" & FileName)
 
         Dim frm As New frmHistory
-        frm.Text = D.SelectSingleNode("/FileName").Attributes.Item("Name").Value
+        frm.Text = D.SelectSingleNode("/FileName").Attributes("Name").Value
         frm.txtPath.Text = Path.GetDirectoryName(FileState)
         frm.Root = RootName
         frm.Config = Parent.Config
 
         For Each V As XmlNode In D.SelectNodes("//File")
-            Dim aLvi As ListViewItem = frm.ListView1.Items.Add(V.Attributes.Item("Build").Value)
-            aLvi.Tag = V.Attributes.Item("UID").Value
+            Dim aLvi As ListViewItem = frm.ListView1.Items.Add(V.Attributes("Build").Value)
+            aLvi.Tag = V.Attributes("UID").Value
             ' IsBeta is tested before IsFinal, so a build carrying both gets the red icon.
-            If V.Attributes.Item("IsBeta").Value = "1" Then
+            If V.Attributes("IsBeta").Value = "1" Then
                 aLvi.ImageKey = "red"
-            ElseIf V.Attributes.Item("IsFinal").Value = "1" Then
+            ElseIf V.Attributes("IsFinal").Value = "1" Then
                 aLvi.ImageKey = "green"
             Else
                 aLvi.ImageKey = "none"
             End If
-            aLvi.SubItems.Add(CDate(V.Attributes.Item("Date").Value).ToString).Name = "Date"
-            aLvi.SubItems.Add(V.Attributes.Item("User").Value)
-            aLvi.SubItems.Add(V.Attributes.Item("Description").Value)
+            aLvi.SubItems.Add(CDate(V.Attributes("Date").Value).ToString).Name = "Date"
+            aLvi.SubItems.Add(V.Attributes("User").Value)
+            aLvi.SubItems.Add(V.Attributes("Description").Value)
         Next
 
         frm.ShowDialog(Parent)

@@ -125,7 +125,7 @@ Public Class Dialogs
     Private Sub Answer(ByVal sender As Object, ByVal e As EventArgs)
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
             If Not f.Visible OrElse Seen.Contains(f) Then Continue For
-            Dim i As Integer = pAnswers.FindIndex(Function(a) a.Key(f))
+            Dim i As Integer = pAnswers.FindIndex(Function(x) x.Key(f))
             If i < 0 Then Continue For
             Dim a As Action(Of Form) = pAnswers(i).Value
             pAnswers.RemoveAt(i)
@@ -181,15 +181,24 @@ Public Class TestSite
         End Set
     End Property
 
-    ''' <summary>Brings the schema up to date and adds a site, as the licence would.</summary>
+    ''' <summary>
+    ''' Creates the schema as the install wizard does, adds the site that the licence would bring and
+    ''' opens the main window, which brings the schema up to date (the 2012.2.0 step is answered Yes).
+    ''' </summary>
     Public Function WithSite(Optional ByVal siteId As Short = 1, Optional ByVal siteName As String = "Test") As TestSite
-        Open().Close()
+        Using cn As New SqlConnection(String.Format("User ID={0};Password={1};Data Source={2};Initial catalog={3}", SqlLogin, SqlPassword, SqlServer, Name))
+            Tools.ExecuteBatch(cn, BridaTia.My.Resources.Resource.SqlDalroriaCreate, Name)
+        End Using
         Sql(Name, "INSERT INTO Sites(SiteID,SiteName,Password,Active) VALUES (@p0,@p1,@p2,1)", siteId, siteName, "pwd")
+        Using d As New Dialogs
+            d.ExpectMessage(DialogResult.Yes)
+            Open()
+        End Using
         Return Me
     End Function
 
-    ''' <summary>Writes the config and opens the main window over it; dialogs answers what it asks.</summary>
-    Public Function Open(Optional ByVal dialogs As Dialogs = Nothing) As MainForm
+    ''' <summary>Writes the config and opens the main window over it.</summary>
+    Public Function Open() As MainForm
         Doc.Save(ConfigBase & ".xml")
         Form = New MainForm(ConfigBase)
         Form.Show()
@@ -229,7 +238,7 @@ Public Class TestSite
 
     ''' <summary>Clicks the toolbar or context button with the plug-in's tag and button tag.</summary>
     Public Sub Click(ByVal plugin As String, ByVal tag As String)
-        Form.GetPlugin(plugin).HandleAction(Plugin.ActionTypes.StripButtonClick, tag)
+        Form.GetPlugin(plugin).HandleAction(BridaTia.Plugin.ActionTypes.StripButtonClick, tag)
         Pump(50)
     End Sub
 
