@@ -114,7 +114,7 @@ Public Class Licences
     End Sub
 
     Private Function ContainsPigmatic() As Boolean
-        If (Control.ModifierKeys And Keys.Control) = Keys.Control Then Return False
+        If (Control.ModifierKeys And Keys.Control) = Keys.Control OrElse Parent.Applications Is Nothing Then Return False
 
         For Each Node As TreeNode In Parent.Applications.RootNode.Nodes
             If Node.Text = "Pigmatic" Then
