@@ -167,7 +167,7 @@ Public Class Updater
 
     ''' <summary>
     ''' The version is the database's extended property 'Version' (class 0), or for a schema the
-    ''' property 'Version_' + Schema. Nothing when the property is missing.
+    ''' property 'Version_' + Schema. Nothing when the property is missing; 0.0.0 when it is empty.
     ''' </summary>
     Public Shared Function GetDbVersion(ByVal Config As Config, ByVal Db As String, ByVal Schema As String) As Version
         With Config.SqlCommand
@@ -178,7 +178,7 @@ Public Class Updater
                 .Connection.ChangeDatabase(Db)
                 Dim Value As Object = .ExecuteScalar()
                 If Value Is Nothing OrElse IsDBNull(Value) Then Return Nothing
-                Return New Version(CStr(Value))
+                Return New Version(IIf(CStr(Value) = "", "0.0.0", CStr(Value)))
             Finally
                 .Connection.Close()
             End Try

@@ -141,6 +141,12 @@ Public Class ApplicationsTests
         Return t
     End Function
 
+    ''' <summary>Holds or lets go the Ctrl key (an X key event to the main window).</summary>
+    Private Sub Ctrl(ByVal down As Boolean)
+        Process.Start(New ProcessStartInfo("xdotool", IIf(down, "keydown", "keyup") & " --window " & S.Form.Handle.ToInt64() & " Control_L") With {.UseShellExecute = False, .RedirectStandardError = True}).WaitForExit()
+        TestSite.Pump(100, Function() (Control.ModifierKeys = Keys.Control) = down)
+    End Sub
+
     ''' <summary>Pumps until the background job has ended and every expected dialog was answered.</summary>
     Private Sub WaitUpdate(ByVal d As Dialogs)
         TestSite.Pump(60000, Function() d.Pending = 0 AndAlso Not S.Form.BackgroundWorker.IsBusy AndAlso S.LogText.Contains(BridaTia.My.Resources.Resource.LogSumarize))
@@ -340,6 +346,30 @@ Public Class ApplicationsTests
         Assert.Equal(1, Sql(S.Name, "SELECT count(*) FROM Languages WHERE AppCode='APX' AND LngCode='DE' AND Enabled=0").Rows(0)(0))
         Assert.Equal("Test DE", Sql(S.Name, "SELECT ResValue FROM Resources WHERE LngCode='DE'").Rows(0)(0))
         Assert.Equal("93", Sql(S.Name, "SELECT ResValue FROM Resources WHERE AppCode='Custom'").Rows(0)(0))
+    End Sub
+
+    <Fact>
+    Public Sub UpdateWithCtrlInstallsOnlyThePartsChosen()
+        Dim template As String = Path.Combine(S.Item("Paths", "Templates"), "sub", "t1.txt")
+        Dim appFile As String = Path.Combine(S.Item("Paths", "Application"), "app.txt")
+        File.Delete(template)
+        File.Delete(appFile)
+        Sel("APX")
+        Using d As New Dialogs
+            d.Expect(Of frmUpdateApp)(Sub(x)
+                                          Ctrl(False)
+                                          x.chbTemplates.Checked = False
+                                          x.chbDatabases.Checked = False
+                                          x.chbLanguages.Checked = False
+                                          x.DialogResult = DialogResult.OK
+                                      End Sub).ExpectMessage(DialogResult.No)
+            Ctrl(True)
+            S.Click("apps", "update")
+            WaitUpdate(d)
+        End Using
+        Assert.True(File.Exists(appFile), S.LogText)
+        Assert.False(File.Exists(template))
+        Assert.DoesNotContain(BridaTia.My.Resources.Resource.LogDbUpdate, S.LogText)
     End Sub
 
     <Fact>
