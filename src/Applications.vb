@@ -938,10 +938,14 @@ Public Class Applications
                                 DetachDB(strs(3))
                             End If
 
-                            Parent.StopEvents = True
-                            Reload()
-                            Activate(pCurrentPath)
-                            Parent.StopEvents = False
+                            ' The list is reloaded once the check event is over: Mono's ListViewItem.Checked
+                            ' goes on with the item after the event.
+                            Parent.BeginInvoke(New MethodInvoker(Sub()
+                                                                     Parent.StopEvents = True
+                                                                     Reload()
+                                                                     Activate(pCurrentPath)
+                                                                     Parent.StopEvents = False
+                                                                 End Sub))
 
                             Return True
 

@@ -82,7 +82,8 @@ Public Class Updater
     ''' Runs the scripts, in the manifest's order, in each existing database file whose
     ''' DatabaseName ("Db" or "Db.Schema") they name, limited to UpdateOnlyDatabase (a file name)
     ''' and UpdateOnlySchema when set; then sets that database's (or schema's) version to
-    ''' /Build/@Version. A failed script stops that database file. Returns the files updated.
+    ''' /Build/@Version, also in its DatabaseFiles row, which the list shows. A failed script stops
+    ''' that database file. Returns the files updated.
     ''' </summary>
     Private Function UpdateDatabases() As Integer
         Dim Count As Integer = 0
@@ -123,6 +124,15 @@ Public Class Updater
             If Failed Then Continue For
             Try
                 SetDbVersion(pConfig, FileName, Schema, Version, GetDbVersion(pConfig, FileName, Schema) IsNot Nothing)
+                With pConfig.SqlCommand
+                    .CommandText = "UPDATE DatabaseFiles SET Version=@Version WHERE DatabaseName=@DatabaseName AND FileName=@FileName"
+                    .Parameters.AddWithValue("@Version", Version)
+                    .Parameters.AddWithValue("@DatabaseName", DbName)
+                    .Parameters.AddWithValue("@FileName", FileName)
+                    .Connection.Open()
+                    .ExecuteNonQuery()
+                    .Connection.Close()
+                End With
                 Progress(FileName & vbTab & Version, ILogWriter.LineStyle.Description)
                 Count += 1
             Catch ex As Exception

@@ -3,8 +3,9 @@ Imports ICSharpCode.SharpZipLib.Zip
 ''' <summary>
 ''' One site (id 93) for the Applications and Updater tests with the rows the licence would bring:
 ''' application APX (module MOD, role ROL, databases APXDB and APXUPD, languages) with a licence
-''' for one computer of MOD, application APZ (database APZDB), two computers and a user; and on
-''' the web server the updates of APX 1.0 and APZ 1.0 and the site's custom script.
+''' for one computer of MOD, application APZ (databases APZDB, APZBIG), two computers and a user; and on
+''' the web server the updates of APX 1.0 and APZ 1.0 and the site's custom script; application APN
+''' has no update.
 ''' </summary>
 Public Class AppsSite
     Implements IDisposable
@@ -13,14 +14,14 @@ Public Class AppsSite
     Public Sub New()
         Site = New TestSite("apps")
         Site.Item("Paths", "DatabaseExternal") = Site.Item("Paths", "Database")
-        ' Applications.Update lowercases these two paths (harmless on Windows only)
+        ' Applications.Update lowercases these two paths: on this file system they must be lowercase
         Site.Item("Paths", "Templates") = Folder(Site.Name & "/templates")
         Site.Item("Paths", "Application") = Folder(Site.Name & "/application")
         Site.WithSite(93, "Apps")
-        Sql(Site.Name, "INSERT INTO Applications(ApplicationCode,ApplicationName,Description,ApplicationVersion,Build) VALUES ('APX','Test','Test application','1.0',1),('APZ','Other','','1.0',1);" &
+        Sql(Site.Name, "INSERT INTO Applications(ApplicationCode,ApplicationName,Description,ApplicationVersion,Build) VALUES ('APX','Test','Test application','1.0',1),('APZ','Other','','1.0',1),('APN','No update','','1.0',1);" &
             "INSERT INTO Modules(ApplicationCode,ModuleCode,ModuleName,Description) VALUES ('APX','MOD','Module','First module');" &
             "INSERT INTO Roles(ApplicationCode,ModuleCode,RoleCode,RoleName) VALUES ('APX','MOD','ROL','Role');" &
-            "INSERT INTO Databases(ApplicationCode,DatabaseName) VALUES ('APX','APXDB'),('APX','APXUPD'),('APZ','APZDB');" &
+            "INSERT INTO Databases(ApplicationCode,DatabaseName) VALUES ('APX','APXDB'),('APX','APXUPD'),('APZ','APZDB'),('APZ','APZBIG');" &
             "INSERT INTO Languages(AppCode,LngCode,Enabled,IsDefault) VALUES ('APX','CZ',1,1),('KRN','EN',0,0),('APX','EN',0,0);" &
             "INSERT INTO Licences(LicenceID,SiteID,ExpirationDate) VALUES (1,93,'2099-01-01');" &
             "INSERT INTO LicenceDetails(RowID,LicenceID,ApplicationCode,ModuleCode,ComputersCount) VALUES (1,1,'APX','MOD',1);" &
@@ -93,15 +94,10 @@ Public Class ApplicationsTests
         Return i
     End Function
 
-    ''' <summary>
-    ''' Checks or unchecks an item as a click does. The handler of a database file reloads the list;
-    ''' Mono's setter then goes on with the item taken out of it and throws.
-    ''' </summary>
+    ''' <summary>Checks or unchecks an item as a click does; the database files reload after it.</summary>
     Private Sub Check(ByVal i As ListViewItem, ByVal value As Boolean)
-        Try
-            i.Checked = value
-        Catch ex As NullReferenceException When i.ListView Is Nothing
-        End Try
+        i.Checked = value
+        TestSite.Pump(100)
     End Sub
 
     ''' <summary>Adds a file of a database with "adddb" and returns its name.</summary>
@@ -228,6 +224,28 @@ Public Class ApplicationsTests
     End Sub
 
     <Fact>
+    Public Sub AddDbPast24FilesNamesTheFileWithThreeDigitsAndAnAlias()
+        Sql(S.Name, "INSERT INTO DatabaseFiles(SiteID,DatabaseName,Suffix) VALUES (93,'APZBIG','24')")
+        Assert.Equal("APZBIG_025", AddFile("APZ", "APZBIG", "big"))
+        Assert.Equal("APZBIG_025", Sql(S.Name, "SELECT Alias FROM DatabaseFiles WHERE Suffix='25'").Rows(0)(0))
+        Assert.True(Exists("APZBIG_025"))
+    End Sub
+
+    <Fact>
+    Public Sub CheckingAFileWhoseFilesAreGoneDropsItsRow()
+        Dim f As String = AddFile("APX", "APXDB", "gone")
+        Check(Item(f), False)
+        File.Delete(Path.Combine(S.Item("Paths", "Database"), f & ".mdf"))
+        Using d As New Dialogs
+            d.ExpectMessage(DialogResult.OK)
+            Check(Item(f), True)
+            Assert.Equal(0, d.Pending)
+        End Using
+        Assert.Equal(0, Sql(S.Name, "SELECT count(*) FROM DatabaseFiles WHERE FileName=@p0", f).Rows(0)(0))
+        Assert.False(Exists(f))
+    End Sub
+
+    <Fact>
     Public Sub UncheckingAFileDetachesItAndCheckingAttachesIt()
         Dim f As String = AddFile("APX", "APXDB", "detach")
         Check(Item(f), False)
@@ -343,6 +361,8 @@ Public Class ApplicationsTests
         Assert.Equal("file", File.ReadAllText(Path.Combine(S.Item("Paths", "Application"), "app.txt")))
         Assert.Equal({"second", "third"}, Sql(f, "SELECT Name FROM Seq ORDER BY Id").Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).ToArray())
         Assert.Equal("1.0.1", Prop(f, "Version"))
+        Sel("APX", "Database\APXUPD")
+        Assert.Equal("1.0.1", Item(f).SubItems(3).Text)
         Assert.Equal(1, Sql(S.Name, "SELECT count(*) FROM Languages WHERE AppCode='APX' AND LngCode='DE' AND Enabled=0").Rows(0)(0))
         Assert.Equal("Test DE", Sql(S.Name, "SELECT ResValue FROM Resources WHERE LngCode='DE'").Rows(0)(0))
         Assert.Equal("93", Sql(S.Name, "SELECT ResValue FROM Resources WHERE AppCode='Custom'").Rows(0)(0))
@@ -395,6 +415,17 @@ Public Class ApplicationsTests
     End Sub
 
     <Fact>
+    Public Sub UpdateNotHeldByTheServerReachesTheLog()
+        Sel("APN")
+        Using d As New Dialogs
+            d.ExpectMessage(DialogResult.Yes)
+            S.Click("apps", "update")
+        End Using
+        Assert.Contains("No update of APN 1.0 is held", S.LogText)
+        Assert.False(S.Form.BackgroundWorker.IsBusy)
+    End Sub
+
+    <Fact>
     Public Sub UpdateDbUpdatesOnlyTheSelectedFile()
         Dim f1 As String = AddFile("APZ", "APZDB", "apz one")
         Dim f2 As String = AddFile("APZ", "APZDB", "apz two")
@@ -405,6 +436,7 @@ Public Class ApplicationsTests
             WaitUpdate(d)
         End Using
         Assert.Equal("1.0.1", Prop(f2, "Version"))
+        Assert.Equal("1.0.1", Item(f2).SubItems(3).Text)
         Assert.Equal("0.0.0", Prop(f1, "Version"))
         Assert.ThrowsAny(Of Exception)(Sub() Sql(f1, "SELECT count(*) FROM Seq"))
     End Sub
