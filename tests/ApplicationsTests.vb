@@ -140,7 +140,7 @@ Public Class ApplicationsTests
     ''' <summary>Holds or lets go the Ctrl key (an X key event to the main window).</summary>
     Private Sub Ctrl(ByVal down As Boolean)
         Process.Start(New ProcessStartInfo("xdotool", IIf(down, "keydown", "keyup") & " --window " & S.Form.Handle.ToInt64() & " Control_L") With {.UseShellExecute = False, .RedirectStandardError = True}).WaitForExit()
-        TestSite.Pump(100, Function() (Control.ModifierKeys = Keys.Control) = down)
+        TestSite.Pump(2000, Function() (Control.ModifierKeys = Keys.Control) = down)
     End Sub
 
     ''' <summary>Pumps until the background job has ended and every expected dialog was answered.</summary>
@@ -384,8 +384,12 @@ Public Class ApplicationsTests
                                           x.DialogResult = DialogResult.OK
                                       End Sub).ExpectMessage(DialogResult.No)
             Ctrl(True)
-            S.Click("apps", "update")
-            WaitUpdate(d)
+            Try
+                S.Click("apps", "update")
+                WaitUpdate(d)
+            Finally
+                Ctrl(False)
+            End Try
         End Using
         Assert.True(File.Exists(appFile), S.LogText)
         Assert.False(File.Exists(template))
