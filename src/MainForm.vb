@@ -456,7 +456,6 @@ Public Class MainForm
       Log.WriteLine("OK", ILogWriter.LineStyle.Proggress, i)
       Log.WriteLine("", ILogWriter.LineStyle.Description)
     End If
-    If Config.DownloadFiles AndAlso DocType <> DocTypes.SignedHash AndAlso DocType <> DocTypes.LicenceId Then Path = "#save#"
 
     Return ret
   End Function
