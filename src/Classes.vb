@@ -417,7 +417,7 @@ Friend Module Tools
       Else
          P = My.Resources.Resource.CopyrightDalroria
       End If
-      Return GetHtml(content) + P
+      Return GetHtml(String.Format(content, Config.DatabaseName, Config.ContactName, Config.ContactEmail, Config.ContactPhone)) + P
    End Function
 
    Function GetSqlVersion(ByVal CompatibilityLevel As Integer) As Short

@@ -33,8 +33,8 @@ Public Class Root : Inherits Plugin
         Select Case Path
             Case ""
                 Parent.WebBrowser.Visible = True
-                ' Config is passed to GetHtml here but not for History. The Main stylesheet takes
-                ' DatabaseName and the contact parameters from it.
+                ' Config is passed to GetHtml here but not for History. The Main text takes
+                ' DatabaseName and the contact from it.
                 Parent.WebBrowser.DocumentText = CStr(Tools.GetHtml(My.Resources.Resource.Main, Parent.Config))
                 Parent.pnlToolbar.Visible = False
                 Parent.pnlGap.Visible = False
