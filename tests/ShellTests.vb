@@ -49,7 +49,7 @@ Public Class ShellTests
         Dim c As Config = Site.Form.Config
         Dim html As String = Tools.GetHtml(BridaTia.My.Resources.Resource.Main, c)
         Assert.Contains("Databáze: " & Site.Name, html)
-        Assert.Contains(String.Format("Kontakt: Jan Novák, jan@example.cz, {0}", c.ContactPhone), html)
+        Assert.Contains(String.Format("Kontakt: {0}, {1}, {2}", c.ContactName, c.ContactEmail, c.ContactPhone), html)
         Assert.Contains(BridaTia.My.Resources.Resource.CopyrightDalroria, html)
         Site.Node("history")
         Assert.Contains(BridaTia.My.Resources.Resource.History, Tools.GetHtml(BridaTia.My.Resources.Resource.History))
@@ -68,7 +68,53 @@ Public Class ShellTests
         Site.Click("root", "save")
         Assert.Equal("7", Saved("Security", "BatchLimit"))
         Assert.Equal("987654321", Contact(1).@Phone)
-        Assert.Equal("Jan Novák", Contact(1).@Name)
+        Assert.Equal(Site.Form.Config.ContactName, Contact(1).@Name)
+    End Sub
+
+    <Fact>
+    Public Sub ContactDialogOnFirstActivationSavesAndSendsTheContact()
+        Site.Close()
+        Site.Item("Contact", "Consent") = ""
+        Using d As New Dialogs
+            d.Expect(Of frmContact)(Sub(f)
+                                        f.txtName.Text = "Eva Malá"
+                                        f.txtEmail.Text = "eva@example.cz"
+                                        f.rbtYes.Checked = True
+                                        f.btnOK.PerformClick()
+                                    End Sub)
+            ' Xvfb has no window manager to activate the window: raise its activation as one would.
+            GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Site.Open(), {EventArgs.Empty})
+            Assert.Equal(0, d.Pending)
+        End Using
+        Assert.Equal("Eva Malá", Saved("Contact", "Name"))
+        Assert.Equal("1", Saved("Contact", "Consent"))
+        Assert.Equal("eva@example.cz", Contact(1).@Email)
+        Assert.Equal("true", Contact(1).@ContactConsent)
+    End Sub
+
+    <Fact>
+    Public Sub LoadTakesTheSiteSetOrTheOneChosen()
+        Sql(Site.Name, "INSERT INTO Sites(SiteID,SiteName,Password,Active) VALUES (2,'Druhá','p2',1)")
+        Sql(Site.Name, "INSERT INTO Sites(SiteID,SiteName,Password,Active) VALUES (3,'Třetí','p3',0)")
+        Try
+            Dim c As New Config(Site.Form.Log, Site.Form, Site.ConfigBase)
+            c.Doc.Open()
+            Using d As New Dialogs
+                d.Expect(Of frmSelectDB)(Sub(f)
+                                             f.ComboBox1.SelectedIndex = 1
+                                             f.btnOK.PerformClick()
+                                         End Sub)
+                c.Load(False)
+                Assert.Equal(0, d.Pending)
+            End Using
+            Assert.Equal("2 - Druhá", c.SiteName)
+            c.Doc.Item("SQL", "SiteId") = "3"
+            c.Load(False)
+            Assert.Equal("3 - Třetí", c.SiteName)
+            Assert.Equal("p3", c.SitePwd)
+        Finally
+            Sql(Site.Name, "DELETE FROM Sites WHERE SiteID>1")
+        End Try
     End Sub
 
     ''' <summary>Puts the program's file history (final builds given) into the web server's projects.xml.</summary>
