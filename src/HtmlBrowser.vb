@@ -19,16 +19,16 @@ Public Class HtmlBrowser
             Dim lFilter As String = ""
             ' The flag order is fixed here, with build first, and does not follow the buttons' Tag
             ' values.
-            If tsbBuild.Checked Then lFilter += "1" Else : lFilter += "0"
-            If tsbBug.Checked Then lFilter += "1" Else : lFilter += "0"
-            If tsbInfo.Checked Then lFilter += "1" Else : lFilter += "0"
-            If tsbQuestion.Checked Then lFilter += "1" Else : lFilter += "0"
-            If tsbTask.Checked Then lFilter += "1" Else : lFilter += "0"
-            If tsbNew.Checked Then lFilter += "1" Else : lFilter += "0"
-            If tsbInProgress.Checked Then lFilter += "1" Else : lFilter += "0"
-            If tsbPaused.Checked Then lFilter += "1" Else : lFilter += "0"
-            If tsbCanceled.Checked Then lFilter += "1" Else : lFilter += "0"
-            If tsbFinished.Checked Then lFilter += "1" Else : lFilter += "0"
+            If tsbBuild.Checked Then lFilter += "1" Else lFilter += "0"
+            If tsbBug.Checked Then lFilter += "1" Else lFilter += "0"
+            If tsbInfo.Checked Then lFilter += "1" Else lFilter += "0"
+            If tsbQuestion.Checked Then lFilter += "1" Else lFilter += "0"
+            If tsbTask.Checked Then lFilter += "1" Else lFilter += "0"
+            If tsbNew.Checked Then lFilter += "1" Else lFilter += "0"
+            If tsbInProgress.Checked Then lFilter += "1" Else lFilter += "0"
+            If tsbPaused.Checked Then lFilter += "1" Else lFilter += "0"
+            If tsbCanceled.Checked Then lFilter += "1" Else lFilter += "0"
+            If tsbFinished.Checked Then lFilter += "1" Else lFilter += "0"
             If tsbauto.Checked Then lFilter += "&autoexpand=1"
             If Not tstxtBy.Text = "" Then lFilter += "&by=" + tstxtBy.Text
             Return lFilter

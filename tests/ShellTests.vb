@@ -142,3 +142,175 @@ Public Class ShellTests
         Assert.Contains(BridaTia.My.Resources.Resource.LogInterupted, Site.LogText)
     End Sub
 End Class
+
+Public Class FirstRunTests
+    <Fact>
+    Public Sub FirstStartGoesThroughTheWizardToTheUpgradedDatabase()
+        Dim db As String = "first" & Guid.NewGuid().ToString("N").Substring(0, 6)
+        Dim cfg As String = Path.Combine(Folder(db), "config")
+        Dim form As MainForm = Nothing
+        Try
+            Using d As New Dialogs
+                d.Expect(Of frmInstallWizard)(Sub(f)
+                                                  f.txtSQLServer.Text = SqlServer
+                                                  f.txtSQLLogin.Text = SqlLogin
+                                                  f.txtSQLPassword.Text = SqlPassword
+                                                  f.txtDatabase.Text = db
+                                                  f.Cfg.Doc.Item("General", "WebServer") = WebServer
+                                                  f.btnTestSQL.PerformClick()
+                                                  ' The site that the licence would bring, once the wizard has made the database.
+                                                  AddHandler f.FormClosed, Sub() Sql(db, "INSERT INTO Sites(SiteID,SiteName,Password,Active) VALUES (1,'Test','pwd',1)")
+                                                  f.btnOK.PerformClick()
+                                              End Sub)
+                d.ExpectMessage(DialogResult.Yes)
+                form = New MainForm(cfg)
+                form.Show()
+                Assert.Equal(0, d.Pending)
+            End Using
+            Assert.Equal("2026.1", form.Config.PDbVersion)
+            Assert.Equal("1 - Test", form.Config.SiteName)
+            Dim x As XElement = XDocument.Load(cfg & ".xml").Root
+            Assert.Equal("Done", x.<Install>.@Status)
+            Assert.Equal({SqlServer, SqlLogin, SqlPassword, db}, {x.<SQL>.@ServerName, x.<SQL>.@UserName, CryptTools.DeCrypt(x.<SQL>.@Password), x.<SQL>.@DatabaseName})
+            ' The update check at start asked the web server (it knows no build) and set the next check.
+            Assert.Equal(Today.AddDays(10).ToString("yyyy-MM-dd"), x.<AutoUpdate>.@NextCheck)
+            Assert.Contains(BridaTia.My.Resources.Resource.LogNewVersionTestingFailed, form.RichTextBox.Text)
+        Finally
+            If form IsNot Nothing Then form.Dispose()
+        End Try
+    End Sub
+End Class
+
+Public Class ShellRulesTests
+    ''' <summary>A config over a file that does not exist (never saved).</summary>
+    Private Function NewConfig() As Config
+        Dim c As New Config(Nothing, Nothing, Path.Combine(Path.GetTempPath(), "none" & Guid.NewGuid().ToString("N")))
+        Assert.False(c.Doc.Open())
+        Return c
+    End Function
+
+    <Fact>
+    Public Sub ConfigDefaultsForUnsetValues()
+        Dim c As Config = NewConfig()
+        Assert.Equal("service.example", c.WebServer)
+        Assert.Equal("30", c.SqlTimeOut)
+        Assert.Equal({5, 10, 113}, {c.BatchLimit, c.AutoUpdateInterval, c.CurrentBuild})
+        Assert.Equal(Today, c.AutoUpdateNextCheck)
+        Assert.Equal(Config.DalroriaVersions.Dalroria25, c.DalroriaVersion)
+        Assert.Equal(Config.Platforms.x64, c.Platform)
+        Assert.Equal("2025", c.ApiVersion)
+        Assert.Equal(LngTools.Languages.Cz, c.DefaultLanguage)
+        Assert.Equal("", c.ApplicationPath)
+        Assert.Equal({False, False, False, False, False, False}, {c.DownloadFiles, c.DownloadAllPlatforms, c.ContactConsent, c.IsContactConsentSet, c.IsContactSet, c.ProjectServiceEnabled})
+        Assert.True(c.ShowUploader)
+        Assert.Equal("1", c.Doc.Item("Security", "Uploader"))
+    End Sub
+
+    <Fact>
+    Public Sub ConfigConvertsStoredValues()
+        Dim c As Config = NewConfig()
+        c.Doc.Item("SQL", "TimeOut") = "0"
+        Assert.Equal("30", c.SqlTimeOut)
+        c.SqlTimeOut = "45"
+        Assert.Equal("45", c.SqlTimeOut)
+        c.Doc.Item("Security", "BatchLimit") = "x"
+        Assert.Equal(5, c.BatchLimit)
+        c.BatchLimit = 8
+        Assert.Equal("8", c.Doc.Item("Security", "BatchLimit"))
+        c.AutoUpdateNextCheck = New Date(2024, 3, 1)
+        Assert.Equal("2024-03-01", c.Doc.Item("AutoUpdate", "NextCheck"))
+        Assert.Equal(New Date(2024, 3, 1), c.AutoUpdateNextCheck)
+        c.Doc.Item("AutoUpdate", "NextCheck") = "2024/03/01"
+        Assert.Equal(Today, c.AutoUpdateNextCheck)
+        c.Doc.Item("Excel", "Version") = "15"
+        Assert.Equal(Config.DalroriaVersions.Dalroria16, c.DalroriaVersion)
+        c.DalroriaVersion = Config.DalroriaVersions.Dalroria22
+        Assert.Equal("22", c.Doc.Item("Excel", "Version"))
+        Assert.Equal({"2022", "x86"}, {c.ApiVersion, c.Platform.ToString()})
+        c.Platform = Config.Platforms.x64
+        Assert.Equal(Config.Platforms.x64, c.Platform)
+        c.DownloadFiles = True
+        c.ContactConsent = False
+        Assert.Equal({"1", "0"}, {c.Doc.Item("Security", "DownloadFiles"), c.Doc.Item("Contact", "Consent")})
+        Assert.True(c.IsContactConsentSet)
+        c.ContactPhone = "123"
+        Assert.True(c.IsContactSet)
+        c.ApplicationPath = "C:\Data\"
+        Assert.Equal("C:\Data", c.ApplicationPath)
+        c.SqlPassword = "Test-Pwd1"
+        Assert.NotEqual("Test-Pwd1", c.Doc.Item("SQL", "Password"))
+        Assert.Equal("Test-Pwd1", c.SqlPassword)
+    End Sub
+
+    <Fact>
+    Public Sub CryptToolsKeepsItsFormat()
+        Assert.Equal("PmIvPGE=", CryptTools.Crypt("ab"))
+        Assert.Equal("ab", CryptTools.DeCrypt("PmIvPGE="))
+        For Each s As String In {"a", "abc", "Test-Pwd1", "x y z"}
+            Assert.Equal(s, CryptTools.DeCrypt(CryptTools.Crypt(s)))
+        Next
+        Assert.Equal("ab", CryptTools.DeCrypt(CryptTools.Crypt("  ab ")))
+        Assert.Equal({"", ""}, {CryptTools.Crypt(""), CryptTools.DeCrypt("")})
+    End Sub
+
+    <Fact>
+    Public Sub ComparersSortFilesAndListItems()
+        Dim files() As FileInfo = {"c.txt", "a.doc", "B.txt", "d.sql"}.Select(Function(n) New FileInfo(Path.Combine(Path.GetTempPath(), n))).ToArray()
+        Array.Sort(files, New PriorizedFileInfoComparer({" b ", "", "A", "b"}))
+        Assert.Equal({"B.txt", "a.doc", "c.txt", "d.sql"}, files.Select(Function(f) f.Name))
+        Array.Sort(files, New FileInfoComparer)
+        Assert.Equal({"a.doc", "B.txt", "c.txt", "d.sql"}, files.Select(Function(f) f.Name))
+        Dim x As New ListViewItem({"x", "10.0.1 (a)"})
+        Dim y As New ListViewItem({"y", "9.0.0 (b)"})
+        Assert.True(New MainForm.ListViewItemComparer(1, False).Compare(x, y) > 0)
+        Assert.True(New MainForm.ListViewItemComparer(1, True).Compare(x, y) < 0)
+        Assert.True(New MainForm.ListViewItemComparer(False).Compare(x, y) < 0)
+        Assert.True(New MainForm.ListViewItemComparer(True).Compare(x, y) > 0)
+        Assert.Equal(0, New MainForm.ListViewItemComparer(5, False).Compare(x, y))
+        Assert.True(New MainForm.ListViewItemComparer(0, False).Compare(New ListViewItem("b. 1"), New ListViewItem("a. 2")) > 0)
+    End Sub
+
+    <Fact>
+    Public Sub FileLogWriterWritesTheDayFileBesideTheExe()
+        Dim dir As String = Path.Combine(Path.GetDirectoryName(Reflection.Assembly.GetEntryAssembly().Location), "Logs")
+        Dim file As String = Path.Combine(dir, String.Format("Log_{0:yyyy-MM-dd}.txt", Today))
+        Dim existed As Boolean = Directory.Exists(dir)
+        Dim start As Integer = If(IO.File.Exists(file), IO.File.ReadAllText(file).Length, 0)
+        Try
+            Dim w As New FileLogWriter
+            w.WriteLine("Krok" & vbTab & "OK")
+            w.WriteLine("Krok" & vbTab & "hotovo")
+            w.WriteLine("")
+            w.WriteLine("a" & vbCrLf & "b" & vbTab & "c" & vbTab & "d", ILogWriter.LineStyle.Err)
+            w.Clear()
+            Dim lines() As String = IO.File.ReadAllText(file).Substring(start).Split({vbCrLf}, StringSplitOptions.None)
+            If start > 0 Then Assert.Equal({"", ""}, lines.Take(2))
+            lines = lines.Skip(If(start > 0, 2, 0)).ToArray()
+            Assert.Equal(6, lines.Length)
+            Assert.Matches("^\d\d:\d\d:\d\d: START$", lines(1))
+            Assert.Matches("^\d\d:\d\d:\d\d: INF - Krok OK hotovo$", lines(3))
+            Assert.Matches("^\d\d:\d\d:\d\d: ERR - a b c d$", lines(4))
+            Assert.Equal(New String("-"c, 99), lines(5))
+        Finally
+            If Not existed Then Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub HtmlBrowserFilterHasTenFlagsThenOptions()
+        Using h As New HtmlBrowser
+            Assert.Equal("1111111111&autoexpand=1", h.Filter)
+            h.tsbBug.Checked = False
+            h.tstxtBy.Text = "ab"
+            Assert.Equal("1011111111&autoexpand=1&by=ab", h.Filter)
+            h.tsbBuild.Checked = False
+            h.tsbFinished.Checked = False
+            h.tsbauto.Checked = False
+            h.tstxtBy.Text = ""
+            Assert.Equal("0011111110", h.Filter)
+            h.Reload()
+            h.Url = "http://" & WebServer & "/Xml/History.aspx?FileNameUID=1"
+            h.Reload()
+        End Using
+    End Sub
+End Class
