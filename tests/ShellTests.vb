@@ -72,6 +72,33 @@ Public Class ShellTests
     End Sub
 
     <Fact>
+    Public Sub ProgramStartsOverTheConfigNamedBesideTheExe()
+        Dim exe As String = GetType(MainForm).Assembly.Location
+        Dim name As String = "config" & Guid.NewGuid().ToString("N").Substring(0, 6)
+        Dim file As String = Path.Combine(Path.GetDirectoryName(exe), name & ".xml")
+        Dim doc As XDocument = XDocument.Load(Site.ConfigBase & ".xml")
+        doc.Root.<AutoUpdate>.@Interval = "10"
+        doc.Save(file)
+        Dim nextCheck As Func(Of String) = Function()
+                                               Try
+                                                   Return XDocument.Load(file).Root.<AutoUpdate>.@NextCheck
+                                               Catch ex As Exception
+                                                   Return Nothing
+                                               End Try
+                                           End Function
+        Dim p As Process = Process.Start(New ProcessStartInfo("mono", """" & exe & """ " & name) With {.UseShellExecute = False})
+        Try
+            ' The main window loads to its end: the update check at start writes the next check.
+            TestSite.Pump(30000, Function() nextCheck() IsNot Nothing OrElse p.HasExited)
+            Assert.Equal(Today.AddDays(10).ToString("yyyy-MM-dd"), nextCheck())
+        Finally
+            If Not p.HasExited Then p.Kill()
+            p.WaitForExit()
+            IO.File.Delete(file)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ContactDialogOnFirstActivationSavesAndSendsTheContact()
         Site.Close()
         Site.Item("Contact", "Consent") = ""
@@ -122,7 +149,7 @@ Public Class ShellTests
         Dim f As String = Path.Combine(WebData, "projects.xml")
         Dim d As XDocument = If(File.Exists(f), XDocument.Load(f), New XDocument(<Projects/>))
         d.Root.Elements("Program").Remove()
-        d.Root.Add(<Program FileNameUID="1AC8E5D2-8297-4578-9F08-AC4C84D1585B" FileName="BridaTia.exe">
+        If builds.Length > 0 Then d.Root.Add(<Program FileNameUID="1AC8E5D2-8297-4578-9F08-AC4C84D1585B" FileName="BridaTia.exe">
                        <%= From b In builds Select <Rev Build=<%= b %> UID=<%= Guid.NewGuid() %> Date="2026-01-02 10:00:00" IsFinal="1"/> %>
                    </Program>)
         d.Save(f)
@@ -130,16 +157,20 @@ Public Class ShellTests
 
     <Fact>
     Public Sub CheckAppFindsNoNewerBuildOrIsAnsweredNo()
-        History(100, 113)
-        Site.Click("root", "checkapp")
-        Assert.Contains(BridaTia.My.Resources.Resource.LogUpadesNotFound, Site.LogText)
-        History(113, 114)
-        Using d As New Dialogs
-            d.ExpectMessage(DialogResult.No)
+        Try
+            History(100, 113)
             Site.Click("root", "checkapp")
-            Assert.Equal(0, d.Pending)
-        End Using
-        Assert.Contains(BridaTia.My.Resources.Resource.LogInterupted, Site.LogText)
+            Assert.Contains(BridaTia.My.Resources.Resource.LogUpadesNotFound, Site.LogText)
+            History(113, 114)
+            Using d As New Dialogs
+                d.ExpectMessage(DialogResult.No)
+                Site.Click("root", "checkapp")
+                Assert.Equal(0, d.Pending)
+            End Using
+            Assert.Contains(BridaTia.My.Resources.Resource.LogInterupted, Site.LogText)
+        Finally
+            History()
+        End Try
     End Sub
 End Class
 
@@ -177,6 +208,26 @@ Public Class FirstRunTests
             Assert.Contains(BridaTia.My.Resources.Resource.LogNewVersionTestingFailed, form.RichTextBox.Text)
         Finally
             If form IsNot Nothing Then form.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub UpdateDbStopsAt2012WhenItsStepIsDeclined()
+        Dim site As New TestSite("decline")
+        Using cn As New SqlClient.SqlConnection(String.Format("User ID={0};Password={1};Data Source={2};Initial catalog={3}", SqlLogin, SqlPassword, SqlServer, site.Name))
+            Tools.ExecuteBatch(cn, BridaTia.My.Resources.Resource.SqlDalroriaCreate, site.Name)
+        End Using
+        Sql(site.Name, "INSERT INTO Sites(SiteID,SiteName,Password,Active) VALUES (1,'Test','pwd',1)")
+        Try
+            Using d As New Dialogs
+                d.ExpectMessage(DialogResult.No)
+                site.Open()
+            End Using
+            Assert.Equal("2012.2.0", site.Form.Config.PDbVersion)
+            Assert.Equal("2012.2.0", Sql(site.Name, "select value from sys.extended_properties where class=0 and name='version'").Rows(0)(0))
+            Assert.Contains(String.Format(BridaTia.My.Resources.Resource.UpdateDalroriaDatabazeCanceled, "2012.3.0"), site.LogText)
+        Finally
+            site.Close()
         End Try
     End Sub
 End Class
@@ -240,6 +291,29 @@ Public Class ShellRulesTests
         c.SqlPassword = "Test-Pwd1"
         Assert.NotEqual("Test-Pwd1", c.Doc.Item("SQL", "Password"))
         Assert.Equal("Test-Pwd1", c.SqlPassword)
+    End Sub
+
+    <Fact>
+    Public Sub SelectConfigOffersTheConfigFilesBesideTheExe()
+        Dim dir As String = Folder("configs" & Guid.NewGuid().ToString("N").Substring(0, 6))
+        Dim doc As New ConfigDocument("x", Nothing)
+        IO.File.WriteAllText(Path.Combine(dir, "configA.xml"), "<CONFIG/>")
+        Assert.Equal(Path.Combine(dir, "configA.xml"), doc.SelectConfig(dir, Nothing))
+        For Each n As String In {"config.xml", "configB.xml", "other.xml"}
+            IO.File.WriteAllText(Path.Combine(dir, n), "<CONFIG/>")
+        Next
+        Dim items() As String = Nothing
+        Using d As New Dialogs
+            d.Expect(Of frmSelectDB)(Sub(f)
+                                         items = f.ComboBox1.Items.Cast(Of String)().ToArray()
+                                         f.ComboBox1.SelectedItem = "B"
+                                         f.btnOK.PerformClick()
+                                     End Sub)
+            Assert.Equal("configB.xml", doc.SelectConfig(dir, Nothing))
+            d.Expect(Of frmSelectDB)(Sub(f) f.btnCancel.PerformClick())
+            Assert.Equal("config.xml", doc.SelectConfig(dir, Nothing))
+        End Using
+        Assert.Equal({"(default)", "A", "B"}, items.OrderBy(Function(s) s))
     End Sub
 
     <Fact>
