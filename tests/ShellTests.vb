@@ -52,7 +52,9 @@ Public Class ShellTests
         Assert.Contains(String.Format("Kontakt: {0}, {1}, {2}", c.ContactName, c.ContactEmail, c.ContactPhone), html)
         Assert.Contains(BridaTia.My.Resources.Resource.CopyrightDalroria, html)
         Site.Node("history")
-        Assert.Contains(BridaTia.My.Resources.Resource.History, Tools.GetHtml(BridaTia.My.Resources.Resource.History))
+        Assert.True(Site.Form.WebBrowser.Visible)
+        Assert.Equal(BridaTia.My.Resources.Resource.LblListOfHistory, Site.Form.StatusLabel.Text)
+        Assert.StartsWith("<html><head><style>" & BridaTia.My.Resources.Resource.Style, Tools.GetHtml(BridaTia.My.Resources.Resource.History))
     End Sub
 
     <Fact>
@@ -78,6 +80,7 @@ Public Class ShellTests
         Dim file As String = Path.Combine(Path.GetDirectoryName(exe), name & ".xml")
         Dim doc As XDocument = XDocument.Load(Site.ConfigBase & ".xml")
         doc.Root.<AutoUpdate>.@Interval = "10"
+        doc.Root.<AutoUpdate>.@NextCheck = Nothing
         doc.Save(file)
         Dim nextCheck As Func(Of String) = Function()
                                                Try
