@@ -1419,7 +1419,7 @@ Public Class ProjectManager
 
         Dim Filter As String = ""
         For Each aFile As IO.FileInfo In Folder.GetFiles
-            Filter = String.Format("*[@FileName='{0}' and @FilePath='{1}']", aFile.Name, Mid(aFile.DirectoryName, RootPath.Length + 2))
+            Filter = String.Format("*[@FileName='{0}' and @FilePath='{1}']", aFile.Name, Mid(aFile.DirectoryName, RootPath.Length + 2).Replace(Path.DirectorySeparatorChar, "\"c))
             If N.SelectNodes(Filter).Count = 0 Then
                 pRedundantFiles.Add(aFile)
             End If

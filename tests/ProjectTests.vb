@@ -1,0 +1,298 @@
+Imports System.Reflection
+Imports System.Xml.Linq
+Imports ICSharpCode.SharpZipLib.Zip
+
+''' <summary>A site whose config turns the project service on, with a database for the project's scripts.</summary>
+Public Class ProjectFixture
+    Implements IDisposable
+    Public ReadOnly Site As TestSite
+    Public ReadOnly Db As String
+
+    Public Sub New()
+        Site = New TestSite("proj")
+        Site.Item("ProjectService", "Enabled") = "1"
+        Site.Item("ProjectService", "Login") = "Dev"
+        Site.Item("ProjectService", "Password") = CryptTools.Crypt("pwd")
+        Site.WithSite()
+        Db = "Main" & Site.Name
+        Sql("master", String.Format("CREATE DATABASE [{0}] ON (NAME={0}, FILENAME='{1}') LOG ON (NAME={0}_log, FILENAME='{2}')", Db, Path.Combine(Folder(Site.Name), Db & ".mdf"), Path.Combine(Folder(Site.Name), Db & "_log.ldf")))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Site.Close()
+    End Sub
+End Class
+
+Public Class ProjectTests
+    Implements IClassFixture(Of ProjectFixture)
+    Private ReadOnly S As TestSite
+    Private ReadOnly Db As String
+    Const Stamp As String = "2024-01-02 10:00:00"
+    Const Cols As String = " Version='1.0.3' Actual='3' BetaFlag='0' FinalFlag='0' BetaBuild='0' FinalBuild='0' Enabled='1' FileDate='" & Stamp & "' UploadDate='" & Stamp & "'"
+
+    Public Sub New(ByVal f As ProjectFixture)
+        S = f.Site
+        Db = f.Db
+        For Each d As String In Directory.GetDirectories(S.Item("Paths", "Source"))
+            Directory.Delete(d, True)
+        Next
+    End Sub
+
+#Region " helpers "
+    ''' <summary>
+    ''' Writes projects.xml with project ABC 1.0 (template Sales\Inv, scripts Main\Views\vwA and
+    ''' Main\Tests\Orders\Totals, file Lang\cz.txt, more scripts, more projects) and selects it with "reload".
+    ''' </summary>
+    Private Sub Open(Optional ByVal scripts As String = "", Optional ByVal projects As String = "")
+        File.WriteAllText(Path.Combine(WebData, "projects.xml"), "<Projects><Application ApplicationCode='ABC' ApplicationName='Abc'><Version ApplicationVersion='1.0' LatestBeta='0' LatestFinal='0' CanBuild='1'>" &
+            "<Templates><Template TemplateCode='Inv' FilePath='Sales' FileName='Inv.xlsx'" & Serve("Templates", "pt1", "Inv.xlsx") & Cols & "/></Templates><Scripts>" &
+            Script("Views", "vwA", "ps1") & Script("Tests\Orders", "Totals", "ps2") & scripts & "</Scripts>" &
+            "<Files><File FilePath='Lang' FileName='cz.txt' StorageName='Files'" & Serve("Files", "pf1", "cz.txt") & Cols & "/></Files>" &
+            "<Databases><Database DatabaseName='Main'/></Databases></Version></Application>" & projects & "</Projects>")
+        S.Node("proj")
+        S.Click("proj", "reload")
+    End Sub
+
+    Private Function Script(ByVal folder As String, ByVal name As String, ByVal uid As String, Optional ByVal more As String = "") As String
+        Return "<Script DatabaseName='Main' Folder='" & folder & "' ScriptName='" & name & "' FilePath='Main\" & folder & "' FileName='" & name & ".sql'" & Serve("Scripts", uid, name & ".sql") & Cols & more & "/>"
+    End Function
+
+    ''' <summary>Puts files/folder/uid.zip holding name on the web server; gives its FileNameUID and FileUID attributes.</summary>
+    Private Shared Function Serve(ByVal folder As String, ByVal uid As String, ByVal name As String) As String
+        Dim z As String = Path.Combine(WebData, "files", folder, uid & ".zip")
+        Directory.CreateDirectory(Path.GetDirectoryName(z))
+        Using o As New ZipOutputStream(File.Create(z))
+            o.PutNextEntry(New ZipEntry(name) With {.DateTime = CDate(Stamp)})
+            Dim b() As Byte = Text.Encoding.UTF8.GetBytes("-- " & name)
+            o.Write(b, 0, b.Length)
+        End Using
+        Return String.Format(" FileNameUID='{0}' FileUID='{1}'", NameUid(uid), uid)
+    End Function
+
+    Private Shared Function NameUid(ByVal uid As String) As String
+        Return "00000000-0000-0000-0000-" & CInt(uid.GetHashCode And &HFFFFFF).ToString("000000000000")
+    End Function
+
+    ''' <summary>The local copy of a project file (path below "ABC 1.0"), written with the server's date when text is given.</summary>
+    Private Function Local(ByVal rel As String, Optional ByVal text As String = Nothing) As String
+        Dim f As String = Path.Combine(S.Item("Paths", "Source"), "ABC 1.0", rel.Replace("\", "/"))
+        If text IsNot Nothing Then
+            Directory.CreateDirectory(Path.GetDirectoryName(f))
+            File.WriteAllText(f, text)
+            File.SetLastWriteTime(f, CDate(Stamp))
+        End If
+        Return f
+    End Function
+
+    ''' <summary>Selects the tree node and then the list rows with the texts given.</summary>
+    Private Sub Pick(ByVal node As String, ParamArray rows() As String)
+        S.Node(node)
+        For Each i As ListViewItem In S.Form.ListView.Items
+            i.Selected = rows.Contains(i.Text)
+        Next
+        S.Pump(50)
+    End Sub
+
+    Private Function Row(ByVal text As String) As ListViewItem
+        Return S.Form.ListView.Items.Cast(Of ListViewItem).FirstOrDefault(Function(i) i.Text = text)
+    End Function
+
+    ''' <summary>The element of projects.xml with the FileUID given (or the project when Nothing).</summary>
+    Private Shared Function Server(Optional ByVal uid As String = Nothing, Optional ByVal attr As String = "FileUID") As XElement
+        Dim d As XDocument = XDocument.Load(Path.Combine(WebData, "projects.xml"))
+        If uid Is Nothing Then Return d.Root.Element("Application").Element("Version")
+        Return d.Root.Descendants.FirstOrDefault(Function(e) CStr(e.Attribute(attr)) = uid)
+    End Function
+
+    Private Sub Edit(ByVal uid As String, ByVal name As String, ByVal value As String)
+        Dim f As String = Path.Combine(WebData, "projects.xml")
+        Dim d As XDocument = XDocument.Load(f)
+        d.Root.Descendants.First(Function(e) CStr(e.Attribute("FileUID")) = uid).SetAttributeValue(name, value)
+        d.Save(f)
+    End Sub
+
+    ''' <summary>Answers the next file dialog (open or save) with the path given.</summary>
+    Private Shared Sub FileAnswer(ByVal file As String)
+        Dim t As New Timer With {.Interval = 50}
+        AddHandler t.Tick, Sub()
+                               Dim f As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.Visible AndAlso x.GetType().Name = "DialogForm")
+                               If f Is Nothing Then Return
+                               t.Stop()
+                               Dim d As Object = Field(f, "owner")
+                               CType(Field(d, "fileNameComboBox"), ComboBox).Text = file
+                               CType(Field(d, "openSaveButton"), Button).PerformClick()
+                           End Sub
+        t.Start()
+    End Sub
+
+    Private Shared Function Field(ByVal o As Object, ByVal name As String) As Object
+        Dim t As Type = o.GetType()
+        Do Until t.GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance) IsNot Nothing
+            t = t.BaseType
+        Loop
+        Return t.GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(o)
+    End Function
+
+    ''' <summary>Waits for the background upload started by a click to end with the list loaded again.</summary>
+    Private Sub Uploaded()
+        S.Pump(15000, Function() S.LogText.Contains("reading"))
+    End Sub
+
+    Private ReadOnly Property PM As Plugin
+        Get
+            Return S.Form.GetPlugin("proj")
+        End Get
+    End Property
+
+    Private Function Button(ByVal tag As String) As ToolStripItem
+        Return S.Form.ToolStrip.Items.Cast(Of ToolStripItem).Concat(S.Form.ContextStrip.Items.Cast(Of ToolStripItem)).First(Function(b) CStr(b.Tag) = "proj\" & tag)
+    End Function
+#End Region
+
+    <Fact>
+    Public Sub LoginAsksCredentialsAndProjectAndBuildsTheTree()
+        S.Click("proj", "logout")
+        S.Form.Config.ProjectServicePassword = ""
+        S.Form.Config.ProjectServiceDefaultProject = "abc1.0"
+        Dim preselected As Integer = -2
+        Try
+            Using d As New Dialogs
+                d.Expect(Of frmLogin)(Sub(f)
+                                          f.txtLoginName.Text = "Dev"
+                                          f.txtPassword.Text = "pwd"
+                                          f.btnOK.PerformClick()
+                                      End Sub)
+                d.Expect(Of frmSelectProjet)(Sub(f)
+                                                 preselected = f.ListBox1.SelectedIndex
+                                                 f.btnOK.PerformClick()
+                                             End Sub)
+                Open(, "<Application ApplicationCode='XYZ' ApplicationName='Xyz'><Version ApplicationVersion='2.0' LatestBeta='0' LatestFinal='0' CanBuild='0'/></Application>")
+                Assert.Equal(0, d.Pending)
+            End Using
+        Finally
+            S.Form.Config.ProjectServicePassword = "pwd"
+        End Try
+        Assert.Equal(0, preselected)
+        Dim p As TreeNode = PM.RootNode.Nodes.Cast(Of TreeNode).Single()
+        Assert.Equal("Abc 1.0", p.Text)
+        Assert.Equal({"Templates", "Main", "Files", "Special"}, p.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+        Assert.NotNull(p.Nodes("Templates").Nodes("Sales"))
+        Assert.NotNull(p.Nodes("Main").Nodes("Tests").Nodes("Orders"))
+        Assert.NotNull(p.Nodes("Files").Nodes("Lang"))
+        Assert.False(Button("login").Visible)
+        Assert.True(Button("logout").Visible)
+    End Sub
+
+    <Fact>
+    Public Sub LogoutClearsTheTreeAndOffersLogin()
+        Open()
+        S.Node("proj")
+        S.Click("proj", "logout")
+        Assert.Equal(0, PM.RootNode.Nodes.Count)
+        Assert.True(Button("login").Visible)
+        Assert.False(Button("logout").Visible)
+        Assert.False(Button("reload").Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub ListsShowFilesWithStateAndSpecialViews()
+        Open(Script("Views", "vwB", "ps3", " CheckID='7' CheckOwner='Other' CheckDate='" & Now.ToString("yyyy-MM-dd HH:mm:ss") & "'"))
+        Edit("pf1", "FileDate", Now.AddDays(-3).ToString("yyyy-MM-dd HH:mm:ss"))
+        S.Click("proj", "reload")
+        Local("Scripts\Main\Views\vwA.sql", "x")
+        Pick("Views")
+        Assert.Equal({"vwA", "vwB"}, S.Form.ListView.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).OrderBy(Function(x) x))
+        Assert.Equal("OK", Row("vwA").SubItems("FileState").Text)
+        Assert.Equal("Missing", Row("vwB").SubItems("FileState").Text)
+        Assert.Equal("Other", Row("vwB").SubItems("CheckOwner").Text)
+        Assert.Equal("3", Row("vwA").SubItems("Version").Text)
+        Pick("Sales")
+        Assert.Equal("Inv", S.Form.ListView.Items(0).Text)
+        Pick("Orders")
+        Assert.Equal("Totals", S.Form.ListView.Items(0).Text)
+        Pick("Checked")
+        Assert.Equal({"vwB.sql"}, S.Form.ListView.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(2).Text))
+        Pick("Last30")
+        Assert.Equal({"cz.txt"}, S.Form.ListView.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(2).Text))
+    End Sub
+
+    <Fact>
+    Public Sub SynchronizeDownloadsFilesFillsTemplatesAndDeletesRedundantOnes()
+        Open()
+        Local("Files\Lang\cz.txt", "mine")
+        File.SetLastWriteTime(Local("Files\Lang\cz.txt"), Now)
+        Local("Scripts\Main\Views\old.sql", "x")
+        S.Node("ABC1.0")
+        Using d As New Dialogs
+            d.ExpectMessage(DialogResult.Yes)
+            S.Click("proj", "synchronize")
+            Assert.Equal(0, d.Pending)
+        End Using
+        Assert.Equal("-- Inv.xlsx", File.ReadAllText(Local("Templates\Sales\Inv.xlsx")))
+        Assert.Equal("-- vwA.sql", File.ReadAllText(Local("Scripts\Main\Views\vwA.sql")))
+        Assert.True(File.Exists(Local("Scripts\Main\Tests\Orders\Totals.sql")))
+        Assert.Equal("mine", File.ReadAllText(Local("Files\Lang\cz.txt")))
+        Assert.False(File.Exists(Local("Scripts\Main\Views\old.sql")))
+        Assert.Contains("Updated  3 from 4 files", S.LogText)
+        Dim t As DataTable = Sql(S.Name, "select TemplateCode, FileName, FileNameUID from Templates where ApplicationCode='ABC'")
+        Assert.Equal({"Inv", "Inv.xlsx", NameUid("pt1")}, t.Rows.Cast(Of DataRow).Single().ItemArray.Select(Function(x) CStr(x)))
+    End Sub
+
+    <Fact>
+    Public Sub CheckAndUncheckMarkTheOwnerOnTheServer()
+        Open()
+        Pick("Views", "vwA")
+        Assert.True(Button("check").Enabled)
+        Assert.False(Button("uncheck").Enabled)
+        S.Click("proj", "check")
+        Assert.Equal("Dev", CStr(Server("ps1").Attribute("CheckOwner")))
+        Assert.Equal("Dev", Row("vwA").SubItems("CheckOwner").Text)
+        Assert.Equal("chb_ok", Row("vwA").ImageKey)
+        Pick("Views", "vwA")
+        S.Click("proj", "uncheck")
+        Assert.Null(Server("ps1").Attribute("CheckOwner"))
+        Assert.Equal("", Row("vwA").SubItems("CheckOwner").Text)
+    End Sub
+
+    <Fact>
+    Public Sub CheckOfAFileHeldBySomeoneElseIsRefused()
+        Open(Script("Views", "vwB", "ps3", " CheckID='7' CheckOwner='Other' CheckDate='" & Stamp & "'"))
+        Pick("Views", "vwA", "vwB")
+        S.Click("proj", "check")
+        Assert.Contains("Unable to check item checked with some one else", S.LogText)
+        Assert.Null(Server("ps1").Attribute("CheckOwner"))
+        Edit("ps1", "CheckOwner", "Other")
+        Pick("Views", "vwA")
+        S.Click("proj", "check")
+        Assert.Contains("vwA.sql is checked out by Other", S.LogText)
+        Pick("Views", "vwA")
+        S.Click("proj", "uncheck")
+        Assert.Contains("Unable to uncheck unchecked item", S.LogText)
+    End Sub
+
+    <Fact>
+    Public Sub CommitUploadsTheDescribedFileAndReleasesIt()
+        Open(Script("Views", "vwB", "ps3", " CheckID='7' CheckOwner='dev' CheckDate='" & Stamp & "'"))
+        Local("Scripts\Main\Views\vwB.sql", "select 2")
+        Pick("Views", "vwB")
+        Using d As New Dialogs
+            d.Expect(Of FrmDescribeFiles)(Sub(f)
+                                              f.txtDescription.Text = "fix"
+                                              f.btnOK.PerformClick()
+                                          End Sub)
+            S.Click("proj", "commit")
+            Uploaded()
+        End Using
+        Dim e As XElement = Server(NameUid("ps3"), "FileNameUID")
+        Assert.Equal("4", CStr(e.Attribute("Actual")))
+        Assert.Null(e.Attribute("CheckOwner"))
+        Assert.Equal({"Dev", "fix"}, {CStr(e.Element("Rev").Attribute("User")), CStr(e.Element("Rev").Attribute("Description"))})
+        Using z As New ZipFile(Path.Combine(WebData, "files", "Scripts", CStr(e.Attribute("FileUID")) & ".zip"))
+            Assert.Equal("select 2", New StreamReader(z.GetInputStream(z.GetEntry("vwB.sql"))).ReadToEnd())
+        End Using
+        Assert.Equal("4", Row("vwB").SubItems("Actual").Text)
+        Pick("Views", "vwA")
+        S.Click("proj", "commit")
+        Assert.Contains("Unable to commit out unchecked item", S.LogText)
+    End Sub
+End Class
