@@ -2087,7 +2087,7 @@ Public Class ProjectManager
         Dim FFlag As New frmSetFlag
         Parent.StopEvents = True
         FFlag.ShowDialog(Parent)
-        Parent.StopEvents = True
+        Parent.StopEvents = False
         Dim Oper As Integer = FFlag.Operation
         ' Operation 0 means nothing was chosen. Parameter 1 flags the selected unchecked rows
         ' and needs a selection; any other parameter changes flags for the whole version.

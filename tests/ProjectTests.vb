@@ -53,17 +53,17 @@ Public Class ProjectTests
         S.Click("proj", "reload")
     End Sub
 
-    Private Function Script(ByVal folder As String, ByVal name As String, ByVal uid As String, Optional ByVal more As String = "") As String
-        Return "<Script DatabaseName='Main' Folder='" & folder & "' ScriptName='" & name & "' FilePath='Main\" & folder & "' FileName='" & name & ".sql'" & Serve("Scripts", uid, name & ".sql") & Cols & more & "/>"
+    Private Function Script(ByVal folder As String, ByVal name As String, ByVal uid As String, Optional ByVal more As String = "", Optional ByVal inner As String = "") As String
+        Return "<Script DatabaseName='Main' Folder='" & folder & "' ScriptName='" & name & "' FilePath='Main\" & folder & "' FileName='" & name & ".sql'" & Serve("Scripts", uid, name & ".sql") & Cols & more & ">" & inner & "</Script>"
     End Function
 
     ''' <summary>Puts files/folder/uid.zip holding name on the web server; gives its FileNameUID and FileUID attributes.</summary>
-    Private Shared Function Serve(ByVal folder As String, ByVal uid As String, ByVal name As String) As String
+    Private Shared Function Serve(ByVal folder As String, ByVal uid As String, ByVal name As String, Optional ByVal content As String = Nothing) As String
         Dim z As String = Path.Combine(WebData, "files", folder, uid & ".zip")
         Directory.CreateDirectory(Path.GetDirectoryName(z))
         Using o As New ZipOutputStream(File.Create(z))
             o.PutNextEntry(New ZipEntry(name) With {.DateTime = CDate(Stamp)})
-            Dim b() As Byte = Text.Encoding.UTF8.GetBytes("-- " & name)
+            Dim b() As Byte = Text.Encoding.UTF8.GetBytes(If(content, "-- " & name))
             o.Write(b, 0, b.Length)
         End Using
         Return String.Format(" FileNameUID='{0}' FileUID='{1}'", NameUid(uid), uid)
@@ -294,5 +294,126 @@ Public Class ProjectTests
         Pick("Views", "vwA")
         S.Click("proj", "commit")
         Assert.Contains("Unable to commit out unchecked item", S.LogText)
+    End Sub
+
+    <Fact>
+    Public Sub RemoveFileDisablesItOnTheServer()
+        Open(Script("Views", "vwB", "ps3", " CheckID='7' CheckOwner='Other' CheckDate='" & Stamp & "'"))
+        Pick("Lang", "cz.txt")
+        Using d As New Dialogs
+            d.ExpectMessage(DialogResult.Yes)
+            S.Click("proj", "removefile")
+        End Using
+        Assert.Equal("0", CStr(Server("pf1").Attribute("Enabled")))
+        Assert.Equal(0, S.Form.ListView.Items.Count)
+        Pick("Views", "vwB")
+        S.Click("proj", "removefile")
+        Assert.Contains("Unable to remove checked file", S.LogText)
+        Assert.Equal("1", CStr(Server("ps3").Attribute("Enabled")))
+    End Sub
+
+    <Fact>
+    Public Sub FlagSetsBuildFlagsOfSelectedFilesOrOfTheVersion()
+        Open()
+        Pick("Views", "vwA")
+        Using d As New Dialogs
+            d.Expect(Of frmSetFlag)(Sub(f)
+                                        f.rbSet1.Checked = True
+                                        f.btnSetBeta.PerformClick()
+                                    End Sub)
+            S.Click("proj", "flag")
+        End Using
+        Assert.Equal({"3", "0"}, {CStr(Server("ps1").Attribute("BetaFlag")), CStr(Server("ps2").Attribute("BetaFlag"))})
+        Assert.False(S.Form.StopEvents)
+        Using d As New Dialogs
+            d.Expect(Of frmSetFlag)(Sub(f)
+                                        f.rbSet2.Checked = True
+                                        f.btnSetFinal.PerformClick()
+                                    End Sub)
+            S.Click("proj", "flag")
+        End Using
+        Assert.Equal({"3", "3", "3"}, {"ps1", "ps2", "pf1"}.Select(Function(u) CStr(Server(u).Attribute("FinalFlag"))))
+    End Sub
+
+    <Fact>
+    Public Sub BuildIsOfferedOnTheProjectAndCreatesABetaBuild()
+        Open()
+        S.Node("Views")
+        Assert.False(Button("build").Enabled)
+        S.Node("ABC1.0")
+        Assert.True(Button("build").Enabled)
+        Using d As New Dialogs
+            d.Expect(Of frmBuild)(Sub(f)
+                                      f.rbtBeta.Checked = True
+                                      f.btnOK.PerformClick()
+                                  End Sub)
+            S.Click("proj", "build")
+        End Using
+        Assert.Equal({"1", "0"}, {CStr(Server().Attribute("LatestBeta")), CStr(Server().Attribute("LatestFinal"))})
+    End Sub
+
+    <Fact>
+    Public Sub HistoryListsRevisionsAndFetchesTheChosenOne()
+        Open(Script("Views", "vwH", "ps5",, "<Rev Build='2' UID='ps5r2' Date='" & Stamp & "' User='Ann' Description='first' IsBeta='1' IsFinal='0' Builds=''/>" &
+                                             "<Rev Build='3' UID='ps5' Date='" & Stamp & "' User='Bob' Description='second' IsBeta='0' IsFinal='1' Builds=''/>"))
+        Serve("Scripts", "ps5r2", "vwH.sql", "old text")
+        Local("Scripts\Main\Views\vwH.sql", "new text")
+        Pick("Views", "vwH")
+        Dim items As String = Nothing
+        Using d As New Dialogs
+            d.Expect(Of frmHistory)(Sub(f)
+                                        items = f.Text & ":" & String.Join(",", f.ListView1.Items.Cast(Of ListViewItem).Select(Function(i) i.Text & i.ImageKey & i.SubItems(2).Text))
+                                        f.ListView1.Items(1).Selected = True
+                                        f.btnOK.PerformClick()
+                                    End Sub)
+            S.Click("proj", "history")
+        End Using
+        Assert.Equal("vwH.sql:3greenBob,2redAnn", items)
+        Assert.Equal("old text", File.ReadAllText(Local("Scripts\Main\Views\vwH.sql")))
+    End Sub
+
+    <Fact>
+    Public Sub AddFolderNamesANewNodeWhoseFilesGoToTheServer()
+        Open()
+        S.Node("Lang")
+        S.Click("proj", "addfolder")
+        Dim n As TreeNode = S.Form.TreeView.SelectedNode
+        Assert.Equal("Lang", n.Parent.Text)
+        Assert.True(n.IsEditing)
+        CType(Field(S.Form.TreeView, "edit_text_box"), TextBox).Text = "Extra"
+        n.EndEdit(False)
+        S.Pump(100)
+        Assert.Equal("Extra", n.Text)
+        Dim src As String = Path.Combine(S.Item("Paths", "New"), "readme.txt")
+        File.WriteAllText(src, "hello")
+        FileAnswer(src)
+        S.Click("proj", "addfile")
+        Uploaded()
+        Dim e As XElement = Server().Element("Files").Elements().Single(Function(x) CStr(x.Attribute("FileName")) = "readme.txt")
+        Assert.Equal("Lang\Extra", CStr(e.Attribute("FilePath")))
+        Assert.Equal("1", CStr(e.Attribute("Actual")))
+        Assert.Equal({"readme.txt"}, S.Form.ListView.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
+    End Sub
+
+    <Fact>
+    Public Sub AddFileRegistersTemplatesAndScriptsUnderCleanNames()
+        Open()
+        Dim src As String = Path.Combine(S.Item("Paths", "New"), "Fakturační CZ 0042.xlsx")
+        File.WriteAllText(src, "sheet")
+        S.Node("Sales")
+        FileAnswer(src)
+        S.Click("proj", "addfile")
+        Uploaded()
+        Dim t As XElement = Server().Element("Templates").Elements().Last()
+        Assert.Equal({"Fakturacni", "Fakturacni.xlsx", "Sales", "1"}, {"TemplateCode", "FileName", "FilePath", "Actual"}.Select(Function(a) CStr(t.Attribute(a))))
+        Assert.Contains("Fakturacni", S.Form.ListView.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
+        src = Path.Combine(S.Item("Paths", "New"), "vwNew.sql")
+        File.WriteAllText(src, "select 3")
+        S.Node("Views")
+        FileAnswer(src)
+        S.Click("proj", "addfile")
+        Uploaded()
+        Dim e As XElement = Server().Element("Scripts").Elements().Last()
+        Assert.Equal({"vwNew", "Views", "Main\Views", "1"}, {"ScriptName", "Folder", "FilePath", "Actual"}.Select(Function(a) CStr(e.Attribute(a))))
     End Sub
 End Class
