@@ -841,7 +841,7 @@ Public Class ProjectManager
                                 ' is newer and the prompt appears.
                                 If CurrentVersion Is Nothing Then CurrentVersion = New Version(0, 0, 0)
                                 If Build > CType(CurrentVersion, Version) AndAlso MsgBox(String.Format("Set version of database {0}{1}to {2}?", Db, vbCrLf, Build), MsgBoxStyle.YesNo, "Update copleted") = MsgBoxResult.Yes Then
-                                    If CurrentVersion.ToString = "0.0.0" Then
+                                    If Updater.GetDbVersion(Parent.Config, Db, aBuild) Is Nothing Then
                                         ' Version.ToString(3) needs at least three components;
                                         ' a two-part build such as "2.1" throws
                                         ' ArgumentException. The extra True argument is passed

@@ -416,4 +416,184 @@ Public Class ProjectTests
         Dim e As XElement = Server().Element("Scripts").Elements().Last()
         Assert.Equal({"vwNew", "Views", "Main\Views", "1"}, {"ScriptName", "Folder", "FilePath", "Actual"}.Select(Function(a) CStr(e.Attribute(a))))
     End Sub
+
+    <Fact>
+    Public Sub GenerateJoinsTheDatabaseFoldersIntoOneScript()
+        Open()
+        Local("Scripts\Main\Views\vwA.sql", "CREATE VIEW vwA AS SELECT 1 AS a" & vbCrLf & "GO")
+        Local("Scripts\Main\Views\_old.sql", "x")
+        Local("Scripts\Main\Functions\fnA.sql", "-- fnA")
+        Local("Scripts\Main\Functions\fnB.sql", "-- fnB")
+        Local("Scripts\Main\Functions\build_order.sql", "fnB" & vbCrLf & "fnA")
+        Local("Scripts\Main\Tables\T.sql", "-- table")
+        Dim out As String = Path.Combine(S.Item("Paths", "New"), "gen" & Guid.NewGuid.ToString("N") & ".sql")
+        S.Node("Main")
+        Assert.True(Button("generate").Visible)
+        Using d As New Dialogs
+            FileAnswer(out)
+            d.ExpectMessage(DialogResult.No)
+            S.Click("proj", "generate")
+            S.Pump(2000, Function() d.Pending = 0)
+        End Using
+        Dim text As String = File.ReadAllText(out).Replace(vbCrLf, vbLf)
+        Assert.Equal(&HEF, File.ReadAllBytes(out)(0))
+        Assert.True(text.IndexOf("-- fnB") < text.IndexOf("-- fnA") AndAlso text.IndexOf("CREATE VIEW vwA") < text.IndexOf("-- fnB"))
+        Assert.Contains("_old.sql" & vbLf & "/    skipped", text)
+        Assert.DoesNotContain("-- table", text)
+        Assert.DoesNotContain("build_order", text)
+        Assert.Contains("-- fnA" & vbLf & "GO", text)
+        Assert.EndsWith("--done" & vbLf, text)
+        Assert.Contains("files count:" & vbTab & "4", S.LogText)
+    End Sub
+
+    <Fact>
+    Public Sub OpenFileAndFolderHandTheLocalPathToTheShell()
+        Open()
+        Dim fake As String = Folder(S.Name & "/fake")
+        Dim said As String = Path.Combine(fake, "said.txt")
+        File.WriteAllText(Path.Combine(fake, "rundll32.exe"), "#!/bin/sh" & vbLf & "echo ""$@"" >> """ & said & """" & vbLf)
+        Process.Start("chmod", "+x """ & Path.Combine(fake, "rundll32.exe") & """").WaitForExit()
+        Dim oldPath As String = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", fake & ":" & oldPath)
+        Try
+            Local("Files\Lang\cz.txt", "x")
+            Pick("Lang", "cz.txt")
+            S.Click("proj", "openfile")
+            S.Click("proj", "openfolder")
+            S.Pump(3000, Function() File.Exists(said) AndAlso File.ReadAllLines(said).Length = 2)
+        Finally
+            Environment.SetEnvironmentVariable("PATH", oldPath)
+        End Try
+        Dim l() As String = File.ReadAllLines(said)
+        Assert.Equal("shell32.dll,OpenAs_RunDLL " & Row("cz.txt").SubItems("FileState").Tag, l(0))
+        Assert.Equal("shell32.dll,OpenAs_RunDLL " & Path.GetDirectoryName(CStr(Row("cz.txt").SubItems("FileState").Tag)), l(1))
+        Assert.Equal(Path.GetFullPath(Local("Files\Lang")), Path.GetFullPath(l(1).Split({" "c}, 2)(1).Replace("\", "/")))
+    End Sub
+
+    Private Sub ChooseDb(ByVal d As Dialogs)
+        d.Expect(Of frmSelectDB)(Sub(f)
+                                     f.ComboBox1.SelectedItem = Db
+                                     f.btnOK.PerformClick()
+                                 End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub RunScriptExecutesItAndRaisesTheDatabaseVersion()
+        Open(Script("Builds", "1.2.3 Upgrade", "ps7") & Script("Builds", "1.2.4 Broken", "ps8"))
+        Sql(Db, "EXEC sp_addextendedproperty 'Version', '0.0.0'")
+        Local("Scripts\Main\Builds\1.2.3 Upgrade.sql", "CREATE TABLE Up1(a int)" & vbCrLf & "GO" & vbCrLf & "INSERT INTO Up1 VALUES(5)" & vbCrLf & "GO")
+        Local("Scripts\Main\Builds\1.2.4 Broken.sql", "CREATE TABLE Up2(a int)" & vbCrLf & "GO" & vbCrLf & "INSERT INTO Nowhere VALUES(5)")
+        Pick("Builds", "1.2.3 Upgrade")
+        Using d As New Dialogs
+            ChooseDb(d)
+            d.ExpectMessage(DialogResult.Yes)
+            S.Click("proj", "runscript")
+            Assert.Equal(0, d.Pending)
+        End Using
+        Assert.Equal(5, CInt(Sql(Db, "select a from Up1").Rows(0)(0)))
+        Assert.Equal("1.2.3", CStr(Sql(Db, "select value from sys.extended_properties where class=0 and name='Version'").Rows(0)(0)))
+        Pick("Builds", "1.2.4 Broken")
+        Using d As New Dialogs
+            ChooseDb(d)
+            S.Click("proj", "runscript")
+        End Using
+        Assert.Contains("Error in batch no. 2", S.LogText)
+        Assert.Equal(0, Sql(Db, "select name from sqlite_master where name='Up2'").Rows.Count)
+        Assert.Equal("1.2.3", CStr(Sql(Db, "select value from sys.extended_properties where class=0 and name='Version'").Rows(0)(0)))
+    End Sub
+
+    <Fact>
+    Public Sub RunScriptsExecutesEveryScriptOfTheFolder()
+        Open()
+        Local("Scripts\Main\Views\vwA.sql", "CREATE TABLE Rs1(a int)")
+        Local("Scripts\Main\Views\Sub\vwB.sql", "CREATE TABLE Rs2(a int)")
+        S.Node("Views")
+        Assert.True(Button("runscripts").Visible)
+        Using d As New Dialogs
+            ChooseDb(d)
+            S.Click("proj", "runscripts")
+        End Using
+        Assert.Equal(2, Sql(Db, "select name from sqlite_master where name in ('Rs1','Rs2')").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub RunTestAndRunTestsShowTheTSQLtResults()
+        Open(Script("Tests\Orders", "Refunds", "ps9"))
+        Sql(Db, "EXEC tSQLt.NewTestClass 'testOrders'")
+        Sql(Db, "CREATE PROCEDURE testOrders.testTotals AS EXEC tSQLt.AssertEquals 1, 1")
+        Sql(Db, "CREATE PROCEDURE testOrders.testRefunds AS EXEC tSQLt.Fail 'refund lost'")
+        Pick("Orders", "Totals")
+        Using d As New Dialogs
+            ChooseDb(d)
+            S.Click("proj", "runtest")
+        End Using
+        Assert.Equal("Success", Row("Totals").SubItems("Result").Text)
+        Assert.Equal("", Row("Refunds").SubItems("Result").Text)
+        Using d As New Dialogs
+            ChooseDb(d)
+            S.Click("proj", "runtests")
+        End Using
+        Assert.Equal("Failure", Row("Refunds").SubItems("Result").Text)
+        Assert.Equal(Drawing.Color.Red, Row("Refunds").SubItems("Result").ForeColor)
+        Assert.Contains("refund lost", S.LogText)
+    End Sub
+
+    <Fact>
+    Public Sub DependencyListsTheObjectsUsingTheScriptsObject()
+        Open(Script("Views", "vwDep", "ps6"))
+        Sql(Db, "CREATE TABLE DepT(a int)")
+        Sql(Db, "CREATE VIEW vwDep AS SELECT a FROM DepT")
+        Sql(Db, "CREATE VIEW vwDepUser AS SELECT a FROM vwDep")
+        Pick("Views", "vwDep")
+        Using d As New Dialogs
+            ChooseDb(d)
+            S.Click("proj", "dependency")
+        End Using
+        Assert.Contains("dbo.vwDepUser", S.LogText)
+        Assert.DoesNotContain("not found", S.LogText)
+    End Sub
+
+    <Fact>
+    Public Sub UpdateFilesCopiesNewerFilesFromTheSourceNamedIn_src()
+        Open()
+        Dim src As String = Folder(S.Name & "/outside")
+        Local("Files\Lang\_src.txt", vbCrLf & src & vbCrLf)
+        Local("Files\Lang\cz.txt", "old")
+        Local("Files\Lang\same.txt", "same")
+        Local("Files\Lang\keep.txt", "mine")
+        File.SetLastWriteTime(Local("Files\Lang\keep.txt"), Now)
+        File.WriteAllText(Path.Combine(src, "cz.txt"), "new")
+        File.WriteAllText(Path.Combine(src, "same.txt"), "same")
+        File.WriteAllText(Path.Combine(src, "keep.txt"), "theirs")
+        File.SetLastWriteTime(Path.Combine(src, "keep.txt"), CDate(Stamp))
+        File.WriteAllText(Path.Combine(src, "extra.txt"), "x")
+        S.Node("Lang")
+        Assert.True(Button("updatefiles").Visible)
+        S.Click("proj", "updatefiles")
+        Assert.Equal("new", File.ReadAllText(Local("Files\Lang\cz.txt")))
+        Assert.Equal("mine", File.ReadAllText(Local("Files\Lang\keep.txt")))
+        Assert.False(File.Exists(Local("Files\Lang\extra.txt")))
+        For Each l As String In {"same.txt" & vbTab & "identic", "keep.txt" & vbTab & "older", "extra.txt" & vbTab & "not found", "Updated files: " & vbTab & "1"}
+            Assert.Contains(l, S.LogText)
+        Next
+    End Sub
+
+    <Theory>
+    <InlineData(1234567, 7)>
+    <InlineData(100000, 5)>
+    <InlineData(25000, 3)>
+    Public Sub UploaderSendsAFifthOfTheFileRoundedAndCappedPerBlock(ByVal size As Integer, ByVal blocks As Integer)
+        Open()
+        Dim f As String = Path.Combine(S.Item("Paths", "New"), "blob" & size & ".zip")
+        Dim b(size - 1) As Byte
+        Call New Random(size).NextBytes(b)
+        File.WriteAllBytes(f, b)
+        Dim ui As New Dalroria.UploadInfo With {.SourceFile = f, .SourceFileType = "zip", .FileName = "cz.txt", .FileNameUID = New Guid(NameUid("pf1"))}
+        S.Form.Log.Clear()
+        Dim u As Object = Activator.CreateInstance(GetType(Uploader), CType(PM, Object).ProjectService, S.Form, S.Form.Log)
+        u.UploadFile(ui)
+        Assert.Equal(blocks, S.LogText.Split(vbCr(0), vbLf(0)).Count(Function(l) l.StartsWith("cz.txt:")) - 1)
+        Assert.True(ui.Uploaded)
+        Assert.Equal(b, File.ReadAllBytes(Path.Combine(WebData, "files", "Files", ui.FileUID.ToString & ".zip")))
+    End Sub
 End Class
