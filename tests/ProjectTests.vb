@@ -43,14 +43,14 @@ Public Class ProjectTests
     ''' Writes projects.xml with project ABC 1.0 (template Sales\Inv, scripts Main\Views\vwA and
     ''' Main\Tests\Orders\Totals, file Lang\cz.txt, more scripts, more projects) and selects it with "reload".
     ''' </summary>
-    Private Sub Open(Optional ByVal scripts As String = "", Optional ByVal projects As String = "")
+    Private Sub Open(Optional ByVal scripts As String = "", Optional ByVal projects As String = "", Optional ByVal button As String = "reload")
         File.WriteAllText(Path.Combine(WebData, "projects.xml"), "<Projects><Application ApplicationCode='ABC' ApplicationName='Abc'><Version ApplicationVersion='1.0' LatestBeta='0' LatestFinal='0' CanBuild='1'>" &
             "<Templates><Template TemplateCode='Inv' FilePath='Sales' FileName='Inv.xlsx'" & Serve("Templates", "pt1", "Inv.xlsx") & Cols & "/></Templates><Scripts>" &
             Script("Views", "vwA", "ps1") & Script("Tests\Orders", "Totals", "ps2") & scripts & "</Scripts>" &
             "<Files><File FilePath='Lang' FileName='cz.txt' StorageName='Files'" & Serve("Files", "pf1", "cz.txt") & Cols & "/></Files>" &
             "<Databases><Database DatabaseName='Main'/></Databases></Version></Application>" & projects & "</Projects>")
         S.Node("proj")
-        S.Click("proj", "reload")
+        S.Click("proj", button)
     End Sub
 
     Private Function Script(ByVal folder As String, ByVal name As String, ByVal uid As String, Optional ByVal more As String = "", Optional ByVal inner As String = "") As String
@@ -166,7 +166,7 @@ Public Class ProjectTests
                                                  preselected = f.ListBox1.SelectedIndex
                                                  f.btnOK.PerformClick()
                                              End Sub)
-                Open(, "<Application ApplicationCode='XYZ' ApplicationName='Xyz'><Version ApplicationVersion='2.0' LatestBeta='0' LatestFinal='0' CanBuild='0'/></Application>")
+                Open(, "<Application ApplicationCode='XYZ' ApplicationName='Xyz'><Version ApplicationVersion='2.0' LatestBeta='0' LatestFinal='0' CanBuild='0'/></Application>", "login")
                 Assert.Equal(0, d.Pending)
             End Using
         Finally
@@ -184,7 +184,7 @@ Public Class ProjectTests
     End Sub
 
     <Fact>
-    Public Sub LogoutClearsTheTreeAndOffersLogin()
+    Public Sub LogoutClearsTheTreeAndACancelledLoginKeepsItEmpty()
         Open()
         S.Node("proj")
         S.Click("proj", "logout")
@@ -192,6 +192,35 @@ Public Class ProjectTests
         Assert.True(Button("login").Visible)
         Assert.False(Button("logout").Visible)
         Assert.False(Button("reload").Enabled)
+        S.Form.Config.ProjectServicePassword = ""
+        Try
+            Using d As New Dialogs
+                d.Expect(Of frmLogin)(Sub(f) f.btnCancel.PerformClick())
+                S.Click("proj", "login")
+                Assert.Equal(0, d.Pending)
+            End Using
+        Finally
+            S.Form.Config.ProjectServicePassword = "pwd"
+        End Try
+        Assert.Equal(0, PM.RootNode.Nodes.Count)
+        Assert.True(Button("login").Visible)
+    End Sub
+
+    <Fact>
+    Public Sub ProjectNodeExistsOnlyWhenTheServiceIsEnabled()
+        Dim d As Xml.XmlDocument = CType(S.Doc.Clone(), Xml.XmlDocument)
+        CType(d.DocumentElement.SelectSingleNode("ProjectService"), Xml.XmlElement).SetAttribute("Enabled", "0")
+        d.Save(S.ConfigBase & "off.xml")
+        Dim f As New MainForm(S.ConfigBase & "off")
+        Try
+            f.Show()
+            TestSite.Pump(300)
+            Assert.NotNull(f.GetPlugin("apps"))
+            Assert.Throws(Of Exception)(Function() f.GetPlugin("proj"))
+            Assert.NotNull(S.Form.GetPlugin("proj"))
+        Finally
+            f.Dispose()
+        End Try
     End Sub
 
     <Fact>
