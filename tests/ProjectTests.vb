@@ -41,7 +41,7 @@ Public Class ProjectTests
 #Region " helpers "
     ''' <summary>
     ''' Writes projects.xml with project ABC 1.0 (template Sales\Inv, scripts Main\Views\vwA and
-    ''' Main\Tests\Orders\Totals, file Lang\cz.txt, more scripts, more projects) and selects it with "reload".
+    ''' Main\Tests\Orders\Totals, file Lang\cz.txt, more scripts, more projects) and selects it with the button given.
     ''' </summary>
     Private Sub Open(Optional ByVal scripts As String = "", Optional ByVal projects As String = "", Optional ByVal button As String = "reload")
         File.WriteAllText(Path.Combine(WebData, "projects.xml"), "<Projects><Application ApplicationCode='ABC' ApplicationName='Abc'><Version ApplicationVersion='1.0' LatestBeta='0' LatestFinal='0' CanBuild='1'>" &
