@@ -841,7 +841,7 @@ Public Class ProjectManager
                                 ' is newer and the prompt appears.
                                 If CurrentVersion Is Nothing Then CurrentVersion = New Version(0, 0, 0)
                                 If Build > CType(CurrentVersion, Version) AndAlso MsgBox(String.Format("Set version of database {0}{1}to {2}?", Db, vbCrLf, Build), MsgBoxStyle.YesNo, "Update copleted") = MsgBoxResult.Yes Then
-                                    If CurrentVersion.ToString = "0.0.0" Then
+                                    If Updater.GetDbVersion(Parent.Config, Db, aBuild) Is Nothing Then
                                         ' Version.ToString(3) needs at least three components;
                                         ' a two-part build such as "2.1" throws
                                         ' ArgumentException. The extra True argument is passed
@@ -1419,7 +1419,7 @@ Public Class ProjectManager
 
         Dim Filter As String = ""
         For Each aFile As IO.FileInfo In Folder.GetFiles
-            Filter = String.Format("*[@FileName='{0}' and @FilePath='{1}']", aFile.Name, Mid(aFile.DirectoryName, RootPath.Length + 2))
+            Filter = String.Format("*[@FileName='{0}' and @FilePath='{1}']", aFile.Name, Mid(aFile.DirectoryName, RootPath.Length + 2).Replace(Path.DirectorySeparatorChar, "\"c))
             If N.SelectNodes(Filter).Count = 0 Then
                 pRedundantFiles.Add(aFile)
             End If
@@ -2087,7 +2087,7 @@ Public Class ProjectManager
         Dim FFlag As New frmSetFlag
         Parent.StopEvents = True
         FFlag.ShowDialog(Parent)
-        Parent.StopEvents = True
+        Parent.StopEvents = False
         Dim Oper As Integer = FFlag.Operation
         ' Operation 0 means nothing was chosen. Parameter 1 flags the selected unchecked rows
         ' and needs a selection; any other parameter changes flags for the whole version.
