@@ -169,9 +169,9 @@ Public Class Engine
 
   ''' <summary>Runs translated SQL with the variables it names; returns columns and rows (columns Nothing for other statements).</summary>
   Function Query(toks As List(Of Tok), ByRef cols As List(Of Col), ByRef rows As List(Of Object())) As Integer
-    Dim tc As New List(Of Boolean)
+    Dim tc As New List(Of Boolean), cn = Conn ' opened first: it loads the schemas of a database just changed to
     Dim text = Translate(toks, Schemas, tc)
-    Using k As New SqliteCommand(text, Conn)
+    Using k As New SqliteCommand(text, cn)
       For Each v In toks.Where(Function(x) x.Kind = "V"c AndAlso Not x.Text.StartsWith("@@")).Select(Function(x) x.Text.ToLowerInvariant()).Distinct()
         If Not Vars.ContainsKey(v) Then Throw New SqlError("Must declare the scalar variable """ & v & """.", 137)
         k.Parameters.Add(New SqliteParameter(v, ToDb(Vars(v))))
