@@ -64,10 +64,10 @@ Public Class LogWriter
 
          If Position = -1 Then
             .SelectionStart = .TextLength
-            Text += vbCr
+            Text += vbLf
          ElseIf Position = -2 Then
             .SelectionStart = .GetFirstCharIndexFromLine(.Lines.Length - 2)
-            Text += vbCr
+            Text += vbLf
          Else
             .SelectionStart = Position
          End If

@@ -41,6 +41,38 @@ Public Class ReplicationSite
         TestSite.Pump(50)
     End Sub
 
+    ''' <summary>
+    ''' Puts batch Number of site SiteId on the web server (or into Folder), in the form another site
+    ''' sends it: the header, the command list and rows FirstRow.. that insert Animals.
+    ''' </summary>
+    Public Function Batch(ByVal siteId As Integer, ByVal number As Integer, ByVal firstRow As Integer, ByVal rows As Integer, Optional ByVal folder As String = Nothing) As String
+        Dim name As String = String.Format("{0}_{1:0000}_{2:0000}", Db, siteId, number)
+        Dim t As String = String.Format("DatabaseName: {0}{5}SiteID: {1}{5}BatchNumber: {2}{5}FirstRow: {3}{5}RowsCount: {4}{5}CheckSumVersion: 1{5}CheckSumValue: 0{5}================{5}Animals: I1{5}{6}{5}", Db, siteId, number, firstRow, rows, vbCrLf, StrDup(80, "="))
+        For i As Integer = firstRow To firstRow + rows - 1
+            t &= String.Format("{0},'2024-01-{1:00} 10:00:00.000','Animals',1,'I',{0},'A{0}'", i, number) & vbCrLf
+        Next
+        folder = If(folder, Path.Combine(WebData, "files", "data", Db))
+        Directory.CreateDirectory(folder)
+        Using z As New ICSharpCode.SharpZipLib.Zip.ZipOutputStream(File.Create(Path.Combine(folder, name & ".zip")))
+            z.PutNextEntry(New ICSharpCode.SharpZipLib.Zip.ZipEntry(name & ".txt"))
+            Dim b() As Byte = Text.Encoding.UTF8.GetBytes(t)
+            z.Write(b, 0, b.Length)
+        End Using
+        Return name
+    End Function
+
+    ''' <summary>
+    ''' Clicks the button and processes messages until the background job it starts has ended. The
+    ''' job's events reach the UI thread through the WinForms context, as under Application.Run (xunit
+    ''' sets its own context on the test thread, which would run them on the thread pool).
+    ''' </summary>
+    Public Sub RunToEnd(ByVal tag As String)
+        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext)
+        Dim bw As ComponentModel.BackgroundWorker = Site.Form.BackgroundWorker
+        Site.Click("apps", tag)
+        TestSite.Pump(30000, Function() Site.Form.BackgroundWorker IsNot bw)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Site.Close()
     End Sub
@@ -66,6 +98,48 @@ Public Class ReplicationTests
         item.Checked = False
         TestSite.Pump(50)
         Assert.Equal(0L, CLng(Sql(R.DbFile, "SELECT Active FROM rep.DataSources WHERE SiteID=3").Rows(0)(0)))
+    End Sub
+
+    <Fact>
+    Public Sub AddDataSourceInsertsTheSitesChosenFromTheWebServersList()
+        R.Batch(8, 1, 1, 1)
+        R.Batch(9, 1, 1, 1)
+        File.WriteAllText(Path.Combine(WebData, "sites.xml"), "<Sites><Site SiteID='8' Client='Farm' Site='East'/><Site SiteID='9' Client='Farm' Site='West'/></Sites>")
+        R.Show("receive")
+        Using d As New Dialogs
+            d.Expect(Of frmAddDataSource)(Sub(f)
+                                              f.ListView1.Items.Cast(Of ListViewItem).Single(Function(i) i.Text = "8").Checked = True
+                                              f.DialogResult = DialogResult.OK
+                                          End Sub)
+            Site.Click("apps", "adddatasource")
+            Assert.Equal(0, d.Pending)
+        End Using
+        Assert.Equal("East", Sql(R.DbFile, "SELECT SiteName FROM rep.DataSources WHERE SiteID=8").Rows(0)(0))
+        Assert.Equal(0, Sql(R.DbFile, "SELECT * FROM rep.DataSources WHERE SiteID=9").Rows.Count)
+        Assert.Contains(Site.Form.ListView.Items.Cast(Of ListViewItem), Function(i) i.SubItems(1).Text = "008")
+    End Sub
+
+    <Fact>
+    Public Sub LoadDataImportsTheBatchesOfTheActiveSourcesUpToTheCountChosen()
+        Sql(R.DbFile, "UPDATE rep.DataSources SET Active=0")
+        Sql(R.DbFile, "INSERT INTO rep.DataSources(SiteID,ClientName,SiteName,DatabaseName) VALUES (7,'Farm','North',@p0)", R.Db)
+        R.Batch(7, 1, 1, 2)
+        R.Batch(7, 2, 3, 2)
+        R.Show("receive")
+        Dim offered As Decimal
+        Using d As New Dialogs
+            d.Expect(Of frmImportCount)(Sub(f)
+                                            offered = f.NumericUpDown1.Maximum
+                                            f.NumericUpDown1.Value = 1
+                                            f.DialogResult = DialogResult.OK
+                                        End Sub)
+            R.RunToEnd("loaddata")
+        End Using
         Console.WriteLine(Site.LogText)
+        Assert.Equal(2D, offered)
+        Assert.Equal("1,2", String.Join(",", Sql(R.DbFile, "SELECT AnimalID FROM Animals WHERE SiteID=7 ORDER BY AnimalID").Rows.Cast(Of DataRow).Select(Function(x) x(0))))
+        Dim row As DataRow = Sql(R.DbFile, "SELECT LastBatchNumber,LastRowNumber FROM rep.DataSources WHERE SiteID=7").Rows(0)
+        Assert.Equal({1L, 2L}, row.ItemArray.Select(Function(x) CLng(x)))
+        Assert.Equal("1", Site.Form.ListView.Items.Cast(Of ListViewItem).Single(Function(i) i.SubItems(1).Text = "007").SubItems(4).Text)
     End Sub
 End Class
