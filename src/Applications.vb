@@ -1472,7 +1472,7 @@ Public Class Applications
 
 
             Directory.CreateDirectory(Path)
-            Directory.CreateDirectory(System.IO.Path.Combine(Path, "Files"))
+            Directory.CreateDirectory(System.IO.Path.Combine(Path, "Data", TempPath))
 
             Parent.Log.WriteLine("", ILogWriter.LineStyle.Description, -1, False, False)
             Parent.Log.WriteLine(My.Resources.Resource.LogSavaBatchesList, ILogWriter.LineStyle.Description, -1, False, False)

@@ -135,11 +135,103 @@ Public Class ReplicationTests
                                         End Sub)
             R.RunToEnd("loaddata")
         End Using
-        Console.WriteLine(Site.LogText)
         Assert.Equal(2D, offered)
         Assert.Equal("1,2", String.Join(",", Sql(R.DbFile, "SELECT AnimalID FROM Animals WHERE SiteID=7 ORDER BY AnimalID").Rows.Cast(Of DataRow).Select(Function(x) x(0))))
         Dim row As DataRow = Sql(R.DbFile, "SELECT LastBatchNumber,LastRowNumber FROM rep.DataSources WHERE SiteID=7").Rows(0)
         Assert.Equal({1L, 2L}, row.ItemArray.Select(Function(x) CLng(x)))
         Assert.Equal("1", Site.Form.ListView.Items.Cast(Of ListViewItem).Single(Function(i) i.SubItems(1).Text = "007").SubItems(4).Text)
+    End Sub
+
+    ''' <summary>Two changes of site 1 made into a batch by "createdatabatch"; returns its number.</summary>
+    Private Function CreateBatch() As Integer
+        Dim n As Integer = Sql(R.DbFile, "SELECT * FROM rep.DataBatches").Rows.Count + 1
+        Sql(R.DbFile, "INSERT INTO Changes(SiteID,TableName,TableVersion,CommandType,RowData) VALUES (1,'Animals',1,'I','1,''Rex'''), (1,'Animals',1,'I','2,''Max''')")
+        R.Show("send")
+        Site.Click("apps", "createdatabatch")
+        Return n
+    End Function
+
+    <Fact>
+    Public Sub CreateDataBatchWritesTheZippedBatchAndRecordsIt()
+        Dim n As Integer = CreateBatch()
+        Dim name As String = String.Format("{0}_0001_{1:0000}", R.Db, n)
+        Dim text As String
+        Using z As New ICSharpCode.SharpZipLib.Zip.ZipFile(Path.Combine(Site.Item("Paths", "Batches"), name & ".zip"))
+            text = New StreamReader(z.GetInputStream(z.GetEntry(name & ".txt"))).ReadToEnd().Replace(vbCr, "")
+        End Using
+        Dim last As Integer = CInt(Sql(R.DbFile, "SELECT MAX(RowID) FROM Changes").Rows(0)(0))
+        Assert.StartsWith(String.Format("DatabaseName: {0}{4}SiteID: 1{4}BatchNumber: {1}{4}FirstRow: {2}{4}LastRow: {3}{4}RowsCount: 2{4}CheckSumVersion: 1{4}CheckSumValue: Animals_0{4}", R.Db, n, last - 1, last, vbLf), text)
+        Assert.Contains("Animals: I1" & vbLf & StrDup(80, "="), text)
+        Assert.Contains(String.Format("{0},'", last), text)
+        Assert.Equal(CLng(last), CLng(Sql(R.DbFile, "SELECT LastRowNumber FROM rep.DataBatches WHERE BatchNumber=@p0", n).Rows(0)(0)))
+        Assert.Equal(0, Sql(R.DbFile, "SELECT * FROM Changes WHERE BatchNumber IS NULL").Rows.Count)
+        Assert.Equal(n.ToString("0000"), Site.Form.ListView.Items(0).SubItems(1).Text)
+    End Sub
+
+    <Fact>
+    Public Sub SendDataBatchUploadsTheUnsentBatchesAndMarksThemSent()
+        Dim n As Integer = CreateBatch()
+        R.RunToEnd("senddatabatch")
+        Assert.True(File.Exists(Path.Combine(WebData, "files", "data", R.Db, String.Format("{0}_0001_{1:0000}.zip", R.Db, n))))
+        Assert.Equal(0, Sql(R.DbFile, "SELECT * FROM rep.DataBatches WHERE SendDate IS NULL").Rows.Count)
+        Assert.NotEqual("", Site.Form.ListView.Items(0).SubItems(6).Text)
+    End Sub
+
+    <Fact>
+    Public Sub ManualSendShowsTheLicenceServersRefusalAndSendsNothing()
+        Dim err As String = Nothing, ok As Boolean = True
+        Site.Node("send")
+        Using d As New Dialogs
+            d.Expect(Of frmSendBatch)(Sub(f)
+                                          f.TxtID.Text = "1"
+                                          f.txtPassword.Text = "pwd"
+                                          f.btnLoad.PerformClick()
+                                          err = f.lblErr.Text
+                                          ok = f.btnOK.Enabled
+                                          f.DialogResult = DialogResult.Cancel
+                                      End Sub)
+            Site.Click("apps", "manualsend")
+            Assert.Equal(0, d.Pending)
+        End Using
+        Assert.Contains("refuses", err)
+        Assert.False(ok)
+        Assert.DoesNotContain("Uploading files", Site.LogText)
+    End Sub
+
+    ''' <summary>Answers the next file dialog (Mono's form of a FileDialog) with the file name given.</summary>
+    Private Shared Function AnswerFileDialog(ByVal fileName As String) As Timer
+        Dim t As New Timer With {.Interval = 50}
+        AddHandler t.Tick, Sub()
+                               Dim f As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.Visible AndAlso x.GetType.Name = "DialogForm")
+                               If f Is Nothing Then Return
+                               t.Stop()
+                               Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+                               Dim fd As Object = f.GetType.GetField("owner", flags).GetValue(f)
+                               CType(GetType(FileDialog).GetField("fileNameComboBox", flags).GetValue(fd), ComboBox).Text = fileName
+                               CType(GetType(FileDialog).GetField("openSaveButton", flags).GetValue(fd), Button).PerformClick()
+                           End Sub
+        t.Start()
+        Return t
+    End Function
+
+    <Fact>
+    Public Sub JoinBatchMergesTheBatchesSavedOffline()
+        Sql(R.DbFile, "INSERT INTO rep.DataSources(SiteID,ClientName,SiteName,DatabaseName) VALUES (6,'Farm','West',@p0)", R.Db)
+        R.Batch(6, 1, 1, 2)
+        R.Batch(6, 2, 3, 1)
+        R.Show("receive")
+        Using d As New Dialogs
+            d.Expect(Of frmSaveUpdates)(Sub(f) f.DialogResult = DialogResult.OK)
+            Site.Form.Applications.SaveBatches(Site.Form.OpenXmlDoc("", MainForm.DocTypes.DataFiles, R.Db), 6, "Farm - West", R.Db)
+        End Using
+        Dim target As String = Path.Combine(Folder(Site.Name), "joined.txt")
+        Site.Form.ListView.Items.Cast(Of ListViewItem).Single(Function(i) i.SubItems(1).Text = "006").Selected = True
+        Using AnswerFileDialog(target)
+            Site.Click("apps", "joinbatch")
+        End Using
+        Dim lines() As String = File.ReadAllLines(target)
+        Assert.Equal({"DatabaseName: " & R.Db, "SiteID: 6", "BatchNumber: 1", "FirstRow: 1", "RowsCount: 3"}, lines.Take(5))
+        Assert.Equal({"Animals: I1", StrDup(80, "=")}, lines.Skip(8).Take(2))
+        Assert.Equal({"1", "2", "3"}, lines.Skip(10).Select(Function(x) x.Split(","c)(0)))
     End Sub
 End Class
