@@ -558,6 +558,7 @@ Public Class DataBatchesManager
         '
         'Register batch files at the service and prepare them for upload
         Try
+            Uploader.UploadInfos.Clear()
             Dim nfo(0) As Dalroria.FileInfo
             Dim id As Integer = 0
             For Each BatchName In files

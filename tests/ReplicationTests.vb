@@ -169,10 +169,14 @@ Public Class ReplicationTests
     End Sub
 
     <Fact>
-    Public Sub SendDataBatchUploadsTheUnsentBatchesAndMarksThemSent()
+    Public Sub SendDataBatchUploadsTheUnsentBatchesAndMarksThemSentEachTime()
         Dim n As Integer = CreateBatch()
         R.RunToEnd("senddatabatch")
-        Assert.True(File.Exists(Path.Combine(WebData, "files", "data", R.Db, String.Format("{0}_0001_{1:0000}.zip", R.Db, n))))
+        n = CreateBatch()
+        R.RunToEnd("senddatabatch")
+        For Each k As Integer In {n - 1, n}
+            Assert.True(File.Exists(Path.Combine(WebData, "files", "data", R.Db, String.Format("{0}_0001_{1:0000}.zip", R.Db, k))))
+        Next
         Assert.Equal(0, Sql(R.DbFile, "SELECT * FROM rep.DataBatches WHERE SendDate IS NULL").Rows.Count)
         Assert.NotEqual("", Site.Form.ListView.Items(0).SubItems(6).Text)
     End Sub
