@@ -47,19 +47,28 @@ Public Class ReplicationSite
     ''' </summary>
     Public Function Batch(ByVal siteId As Integer, ByVal number As Integer, ByVal firstRow As Integer, ByVal rows As Integer, Optional ByVal folder As String = Nothing) As String
         Dim name As String = String.Format("{0}_{1:0000}_{2:0000}", Db, siteId, number)
-        Dim t As String = String.Format("DatabaseName: {0}{5}SiteID: {1}{5}BatchNumber: {2}{5}FirstRow: {3}{5}RowsCount: {4}{5}CheckSumVersion: 1{5}CheckSumValue: 0{5}================{5}Animals: I1{5}{6}{5}", Db, siteId, number, firstRow, rows, vbCrLf, StrDup(80, "="))
+        Dim t As String = Header(siteId, number, firstRow, "RowsCount: " & rows) & "Animals: I1" & vbCrLf & StrDup(80, "=") & vbCrLf
         For i As Integer = firstRow To firstRow + rows - 1
             t &= String.Format("{0},'2024-01-{1:00} 10:00:00.000','Animals',1,'I',{0},'A{0}'", i, number) & vbCrLf
         Next
-        folder = If(folder, Path.Combine(WebData, "files", "data", Db))
+        Zip(If(folder, Path.Combine(WebData, "files", "data", Db)), name, t)
+        Return name
+    End Function
+
+    ''' <summary>A batch's header lines up to its separator, with the line given where RowsCount stands.</summary>
+    Public Function Header(ByVal siteId As Integer, ByVal number As Integer, ByVal firstRow As Integer, ByVal rowsLine As String) As String
+        Return String.Format("DatabaseName: {0}{5}SiteID: {1}{5}BatchNumber: {2}{5}FirstRow: {3}{5}{4}{5}CheckSumVersion: 1{5}CheckSumValue: 0{5}================{5}", Db, siteId, number, firstRow, rowsLine, vbCrLf)
+    End Function
+
+    ''' <summary>Writes Folder/Name.zip with the one entry Name.txt that holds Content.</summary>
+    Public Shared Sub Zip(ByVal folder As String, ByVal name As String, ByVal content As String)
         Directory.CreateDirectory(folder)
         Using z As New ICSharpCode.SharpZipLib.Zip.ZipOutputStream(File.Create(Path.Combine(folder, name & ".zip")))
             z.PutNextEntry(New ICSharpCode.SharpZipLib.Zip.ZipEntry(name & ".txt"))
-            Dim b() As Byte = Text.Encoding.UTF8.GetBytes(t)
+            Dim b() As Byte = Text.Encoding.UTF8.GetBytes(content)
             z.Write(b, 0, b.Length)
         End Using
-        Return name
-    End Function
+    End Sub
 
     ''' <summary>
     ''' Clicks the button and processes messages until the background job it starts has ended. The
@@ -237,5 +246,41 @@ Public Class ReplicationTests
         Assert.Equal({"DatabaseName: " & R.Db, "SiteID: 6", "BatchNumber: 1", "FirstRow: 1", "RowsCount: 3"}, lines.Take(5))
         Assert.Equal({"Animals: I1", StrDup(80, "=")}, lines.Skip(8).Take(2))
         Assert.Equal({"1", "2", "3"}, lines.Skip(10).Select(Function(x) x.Split(","c)(0)))
+    End Sub
+
+    <Fact>
+    Public Sub ImportTakesOnlyTheBatchThatContinuesTheSourcesLastBatchAndRow()
+        Sql(R.DbFile, "INSERT INTO rep.DataSources(SiteID,ClientName,SiteName,DatabaseName,LastBatchNumber,LastRowNumber) VALUES (5,'Farm','Hill',@p0,3,30)", R.Db)
+        Sql(R.DbFile, "INSERT INTO rep.DataSources(SiteID,ClientName,SiteName,DatabaseName) VALUES (4,'Farm','Vale',@p0)", R.Db)
+        Dim dir As String = Folder(Site.Name & "/import")
+        Dim rep As New Replicator(Site.Form.Config, Nothing) With {.SourcePath = dir, .DbLogicalName = R.Db, .DbPhysicalName = R.DbFile}
+        Dim import As Action(Of Integer, Integer, Integer) = Sub(s, n, first) rep.ImportBatch(s, n, R.Batch(s, n, first, 1, dir), Now, False)
+        Assert.Equal(String.Format(BridaTia.My.Resources.Resource.BatchImportError1, 5, vbCrLf, 3), Assert.Throws(Of Exception)(Sub() import(5, 5, 31)).Message)
+        Assert.Equal(String.Format(BridaTia.My.Resources.Resource.BatchImportError2, 4, 35, vbCrLf, 30, 3), Assert.Throws(Of Exception)(Sub() import(5, 4, 35)).Message)
+        import(5, 4, 31)
+        import(4, 2, 0)
+        Assert.Equal("4 31,2 0", String.Join(",", Sql(R.DbFile, "SELECT LastBatchNumber,LastRowNumber FROM rep.DataSources WHERE SiteID IN (5,4) ORDER BY SiteID DESC").Rows.Cast(Of DataRow).Select(Function(x) x(0) & " " & x(1))))
+    End Sub
+
+    <Fact>
+    Public Sub BatchJoinerMergesCommandListsAndTakesNoBatchWithoutItsHeaderLines()
+        Dim dir As String = Folder(Site.Name & "/join")
+        ReplicationSite.Zip(dir, "a", R.Header(2, 1, 1, "RowsCount: 1") & "Animals: I1,U1" & vbCrLf & "===" & vbCrLf & "a-row" & vbCrLf)
+        ReplicationSite.Zip(dir, "b", R.Header(2, 2, 2, "RowsCount:2") & "Animals: U1,D1" & vbCrLf & "Pens: I1" & vbCrLf & "===" & vbCrLf & "b-row" & vbCrLf)
+        ReplicationSite.Zip(dir, "c", R.Header(2, 3, 4, "LastRow: 4" & vbCrLf & "RowsCount: 1") & "Pens: U1" & vbCrLf & "===" & vbCrLf & "c-row" & vbCrLf)
+        ReplicationSite.Zip(dir, "d", R.Header(2, 3, 4, "RowsCount: 1") & "Pens" & vbCrLf & "===" & vbCrLf & "d-row" & vbCrLf)
+        Dim j As New BatchJoiner(Site.Form, "rules")
+        j.Add(dir, "", "a", "1")
+        j.Add(dir, "", "b", "2")
+        Dim k As New BatchJoiner(Site.Form, "rules")
+        Assert.Contains("RowsCount", Assert.Throws(Of Exception)(Sub() k.Add(dir, "", "c", "3")).Message)
+        Assert.Contains(":", Assert.Throws(Of Exception)(Sub() k.Add(dir, "", "d", "3")).Message)
+        Dim target As String = Path.Combine(dir, "joined.txt")
+        Using AnswerFileDialog(target)
+            j.Finish()
+        End Using
+        Dim lines() As String = File.ReadAllLines(target)
+        Assert.Equal({"BatchNumber: 1", "FirstRow: 1", "RowsCount: 3"}, lines.Skip(2).Take(3))
+        Assert.Equal({"Animals: I1,U1,D1", "Pens: I1", StrDup(80, "="), "a-row", "b-row"}, lines.Skip(8))
     End Sub
 End Class
