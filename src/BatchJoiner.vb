@@ -27,8 +27,9 @@ Public Class BatchJoiner
     End Sub
 
     Public Sub Add(ByVal Path As String, ByVal Folder As String, ByVal File As String, ByVal Number As String)
-        ' A batch must open with the eight header lines in exactly this order. A missing or
-        ' misplaced line throws before this batch adds anything to _data.
+        ' A batch must open with the eight header lines in exactly this order (an optional LastRow
+        ' after FirstRow aside). A missing or misplaced line throws before this batch adds anything
+        ' to _data.
         Dim reader As StreamReader = Tools.DownloadReader(Path, Folder, File + ".zip", 1250, 0, "")
         Dim line As String
 
@@ -71,6 +72,8 @@ Public Class BatchJoiner
         End If
 
         line = reader.ReadLine
+        ' A LastRow line (CreateDataBatch writes one) is skipped, as Replicator does.
+        If line.StartsWith("LastRow: ") Then line = reader.ReadLine
         ' Row counts are summed across batches: 120 and 80 give "RowsCount: 200". A
         ' non-numeric count makes CInt throw.
         If line.StartsWith("RowsCount:") Then

@@ -43,11 +43,11 @@ Public Class ReplicationSite
 
     ''' <summary>
     ''' Puts batch Number of site SiteId on the web server (or into Folder), in the form another site
-    ''' sends it: the header, the command list and rows FirstRow.. that insert Animals.
+    ''' sends it (as CreateDataBatch writes it): the header, the command list and rows FirstRow.. that insert Animals.
     ''' </summary>
     Public Function Batch(ByVal siteId As Integer, ByVal number As Integer, ByVal firstRow As Integer, ByVal rows As Integer, Optional ByVal folder As String = Nothing) As String
         Dim name As String = String.Format("{0}_{1:0000}_{2:0000}", Db, siteId, number)
-        Dim t As String = Header(siteId, number, firstRow, "RowsCount: " & rows) & "Animals: I1" & vbCrLf & StrDup(80, "=") & vbCrLf
+        Dim t As String = Header(siteId, number, firstRow, "LastRow: " & (firstRow + rows - 1) & vbCrLf & "RowsCount: " & rows) & "Animals: I1" & vbCrLf & StrDup(80, "=") & vbCrLf
         For i As Integer = firstRow To firstRow + rows - 1
             t &= String.Format("{0},'2024-01-{1:00} 10:00:00.000','Animals',1,'I',{0},'A{0}'", i, number) & vbCrLf
         Next
@@ -266,8 +266,8 @@ Public Class ReplicationTests
     Public Sub BatchJoinerMergesCommandListsAndTakesNoBatchWithoutItsHeaderLines()
         Dim dir As String = Folder(Site.Name & "/join")
         ReplicationSite.Zip(dir, "a", R.Header(2, 1, 1, "RowsCount: 1") & "Animals: I1,U1" & vbCrLf & "===" & vbCrLf & "a-row" & vbCrLf)
-        ReplicationSite.Zip(dir, "b", R.Header(2, 2, 2, "RowsCount:2") & "Animals: U1,D1" & vbCrLf & "Pens: I1" & vbCrLf & "===" & vbCrLf & "b-row" & vbCrLf)
-        ReplicationSite.Zip(dir, "c", R.Header(2, 3, 4, "LastRow: 4" & vbCrLf & "RowsCount: 1") & "Pens: U1" & vbCrLf & "===" & vbCrLf & "c-row" & vbCrLf)
+        ReplicationSite.Zip(dir, "b", R.Header(2, 2, 2, "LastRow: 3" & vbCrLf & "RowsCount:2") & "Animals: U1,D1" & vbCrLf & "Pens: I1" & vbCrLf & "===" & vbCrLf & "b-row" & vbCrLf)
+        ReplicationSite.Zip(dir, "c", R.Header(2, 3, 4, "LastRow: 4") & "Pens: U1" & vbCrLf & "===" & vbCrLf & "c-row" & vbCrLf)
         ReplicationSite.Zip(dir, "d", R.Header(2, 3, 4, "RowsCount: 1") & "Pens" & vbCrLf & "===" & vbCrLf & "d-row" & vbCrLf)
         Dim j As New BatchJoiner(Site.Form, "rules")
         j.Add(dir, "", "a", "1")
