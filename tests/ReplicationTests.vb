@@ -178,6 +178,24 @@ Public Class ReplicationTests
     End Sub
 
     <Fact>
+    Public Sub CreateDataBatchClosesAGapInTheChangesWhenAskedAndMakesTheBatchNextTime()
+        Dim n As Integer = Sql(R.DbFile, "SELECT * FROM rep.DataBatches").Rows.Count + 1
+        Sql(R.DbFile, "INSERT INTO Changes(SiteID,TableName,TableVersion,CommandType,RowData) VALUES (1,'Animals',1,'I','1,''Rex'''), (1,'Animals',1,'I','2,''Max'''), (1,'Animals',1,'I','3,''Bo''')")
+        Dim last As Long = CLng(Sql(R.DbFile, "SELECT MAX(RowID) FROM Changes").Rows(0)(0))
+        Sql(R.DbFile, "DELETE Changes WHERE RowID=@p0", last - 2)
+        R.Show("send")
+        Using d As New Dialogs
+            d.ExpectMessage(DialogResult.OK)
+            Site.Click("apps", "createdatabatch")
+            Assert.Equal(0, d.Pending)
+        End Using
+        Assert.Equal({last - 2, last}, Sql(R.DbFile, "SELECT RowID FROM Changes WHERE BatchNumber IS NULL ORDER BY RowID").Rows.Cast(Of DataRow).Select(Function(x) CLng(x(0))))
+        Assert.Equal(n - 1, Sql(R.DbFile, "SELECT * FROM rep.DataBatches").Rows.Count)
+        Site.Click("apps", "createdatabatch")
+        Assert.Equal(CLng(n), CLng(Sql(R.DbFile, "SELECT BatchNumber FROM Changes WHERE RowID=@p0", last - 2).Rows(0)(0)))
+    End Sub
+
+    <Fact>
     Public Sub SendDataBatchUploadsTheUnsentBatchesAndMarksThemSentEachTime()
         Dim n As Integer = CreateBatch()
         R.RunToEnd("senddatabatch")
