@@ -42,8 +42,8 @@ Public Class ReplicationSite
     End Sub
 
     ''' <summary>
-    ''' Puts batch Number of site SiteId on the web server (or into Folder), in the form another site
-    ''' sends it (as CreateDataBatch writes it): the header, the command list and rows FirstRow.. that insert Animals.
+    ''' Puts batch Number of site SiteId on the web server (or into Folder) as CreateDataBatch writes
+    ''' it: the header, the command list and rows FirstRow.. that insert Animals.
     ''' </summary>
     Public Function Batch(ByVal siteId As Integer, ByVal number As Integer, ByVal firstRow As Integer, ByVal rows As Integer, Optional ByVal folder As String = Nothing) As String
         Dim name As String = String.Format("{0}_{1:0000}_{2:0000}", Db, siteId, number)
@@ -111,18 +111,23 @@ Public Class ReplicationTests
 
     <Fact>
     Public Sub AddDataSourceInsertsTheSitesChosenFromTheWebServersList()
-        R.Batch(8, 1, 1, 1)
-        R.Batch(9, 1, 1, 1)
-        File.WriteAllText(Path.Combine(WebData, "sites.xml"), "<Sites><Site SiteID='8' Client='Farm' Site='East'/><Site SiteID='9' Client='Farm' Site='West'/></Sites>")
+        For Each s As Integer In {8, 9, 10}
+            R.Batch(s, 1, 1, 1)
+        Next
+        Sql(R.DbFile, "INSERT INTO rep.DataSources(SiteID,ClientName,SiteName,DatabaseName) VALUES (10,'Farm','Old',@p0)", R.Db)
+        File.WriteAllText(Path.Combine(WebData, "sites.xml"), "<Sites><Site SiteID='8' Client='Farm' Site='East'/><Site SiteID='9' Client='Farm' Site='West'/><Site SiteID='10' Client='Farm' Site='Old'/></Sites>")
         R.Show("receive")
+        Dim offered As String = Nothing
         Using d As New Dialogs
             d.Expect(Of frmAddDataSource)(Sub(f)
+                                              offered = String.Join(",", f.ListView1.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
                                               f.ListView1.Items.Cast(Of ListViewItem).Single(Function(i) i.Text = "8").Checked = True
                                               f.DialogResult = DialogResult.OK
                                           End Sub)
             Site.Click("apps", "adddatasource")
             Assert.Equal(0, d.Pending)
         End Using
+        Assert.Equal("8,9", offered)
         Assert.Equal("East", Sql(R.DbFile, "SELECT SiteName FROM rep.DataSources WHERE SiteID=8").Rows(0)(0))
         Assert.Equal(0, Sql(R.DbFile, "SELECT * FROM rep.DataSources WHERE SiteID=9").Rows.Count)
         Assert.Contains(Site.Form.ListView.Items.Cast(Of ListViewItem), Function(i) i.SubItems(1).Text = "008")
