@@ -10,7 +10,6 @@ Public Class ReplicationSite
 
     Public Sub New()
         Site.Item("Security", "BatchLimit") = "1"
-        Site.Item("Security", "DownloadFiles") = "1"
         Site.WithSite()
         Db = "P" & Site.Name.Substring(4).ToUpper
         DbFile = Db & "_001"
@@ -216,7 +215,10 @@ Public Class ReplicationTests
     <Fact>
     Public Sub ManualSendShowsTheLicenceServersRefusalAndSendsNothing()
         Dim err As String = Nothing, ok As Boolean = True
+        Site.Form.Config.DownloadFiles = True
         Site.Node("send")
+        Site.Form.Config.DownloadFiles = False
+        Assert.True(Site.Form.ToolStrip.Items.Cast(Of ToolStripItem).Single(Function(b) CStr(b.Tag) = "apps\manualsend").Visible)
         Using d As New Dialogs
             d.Expect(Of frmSendBatch)(Sub(f)
                                           f.TxtID.Text = "1"
@@ -251,15 +253,21 @@ Public Class ReplicationTests
     End Function
 
     <Fact>
-    Public Sub JoinBatchMergesTheBatchesSavedOffline()
+    Public Sub OfflineLoadDataSavesTheBatchesThatJoinBatchMerges()
+        Sql(R.DbFile, "UPDATE rep.DataSources SET Active=0")
         Sql(R.DbFile, "INSERT INTO rep.DataSources(SiteID,ClientName,SiteName,DatabaseName) VALUES (6,'Farm','West',@p0)", R.Db)
         R.Batch(6, 1, 1, 2)
         R.Batch(6, 2, 3, 1)
         R.Show("receive")
+        Site.Form.Config.DownloadFiles = True
         Using d As New Dialogs
             d.Expect(Of frmSaveUpdates)(Sub(f) f.DialogResult = DialogResult.OK)
-            Site.Form.Applications.SaveBatches(Site.Form.OpenXmlDoc("", MainForm.DocTypes.DataFiles, R.Db), 6, "Farm - West", R.Db)
+            Site.Click("apps", "loaddata")
+            Site.Form.Config.DownloadFiles = False
+            Assert.Equal(0, d.Pending)
         End Using
+        Assert.True(File.Exists(Path.Combine(Site.Item("Paths", "Offline"), "Data", "Site_0006", R.Db & "_0006_0002.zip")))
+        Assert.Equal(0, Sql(R.DbFile, "SELECT * FROM Animals WHERE SiteID=6").Rows.Count)
         Dim target As String = Path.Combine(Folder(Site.Name), "joined.txt")
         Site.Form.ListView.Items.Cast(Of ListViewItem).Single(Function(i) i.SubItems(1).Text = "006").Selected = True
         Using AnswerFileDialog(target)
