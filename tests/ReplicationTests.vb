@@ -132,13 +132,21 @@ Public Class ReplicationTests
         Assert.Contains(Site.Form.ListView.Items.Cast(Of ListViewItem), Function(i) i.SubItems(1).Text = "008")
     End Sub
 
+    ''' <summary>
+    ''' Makes site SiteId the one active data source, with its batches 1 (rows 1-2) and 2 (rows 3-4)
+    ''' on the web server, and opens the list.
+    ''' </summary>
+    Private Sub OnlyActiveSource(ByVal siteId As Integer, ByVal siteName As String)
+        Sql(R.DbFile, "UPDATE rep.DataSources SET Active=0")
+        Sql(R.DbFile, "INSERT INTO rep.DataSources(SiteID,ClientName,SiteName,DatabaseName) VALUES (@p0,'Farm',@p1,@p2)", siteId, siteName, R.Db)
+        R.Batch(siteId, 1, 1, 2)
+        R.Batch(siteId, 2, 3, 2)
+        R.Show("receive")
+    End Sub
+
     <Fact>
     Public Sub LoadDataImportsTheBatchesOfTheActiveSourcesUpToTheCountChosen()
-        Sql(R.DbFile, "UPDATE rep.DataSources SET Active=0")
-        Sql(R.DbFile, "INSERT INTO rep.DataSources(SiteID,ClientName,SiteName,DatabaseName) VALUES (7,'Farm','North',@p0)", R.Db)
-        R.Batch(7, 1, 1, 2)
-        R.Batch(7, 2, 3, 2)
-        R.Show("receive")
+        OnlyActiveSource(7, "North")
         Dim offered As Decimal
         Using d As New Dialogs
             d.Expect(Of frmImportCount)(Sub(f)
@@ -254,11 +262,7 @@ Public Class ReplicationTests
 
     <Fact>
     Public Sub OfflineLoadDataSavesTheBatchesThatJoinBatchMerges()
-        Sql(R.DbFile, "UPDATE rep.DataSources SET Active=0")
-        Sql(R.DbFile, "INSERT INTO rep.DataSources(SiteID,ClientName,SiteName,DatabaseName) VALUES (6,'Farm','West',@p0)", R.Db)
-        R.Batch(6, 1, 1, 2)
-        R.Batch(6, 2, 3, 1)
-        R.Show("receive")
+        OnlyActiveSource(6, "West")
         Site.Form.Config.DownloadFiles = True
         Using d As New Dialogs
             d.Expect(Of frmSaveUpdates)(Sub(f) f.DialogResult = DialogResult.OK)
@@ -274,9 +278,9 @@ Public Class ReplicationTests
             Site.Click("apps", "joinbatch")
         End Using
         Dim lines() As String = File.ReadAllLines(target)
-        Assert.Equal({"DatabaseName: " & R.Db, "SiteID: 6", "BatchNumber: 1", "FirstRow: 1", "RowsCount: 3"}, lines.Take(5))
+        Assert.Equal({"DatabaseName: " & R.Db, "SiteID: 6", "BatchNumber: 1", "FirstRow: 1", "RowsCount: 4"}, lines.Take(5))
         Assert.Equal({"Animals: I1", StrDup(80, "=")}, lines.Skip(8).Take(2))
-        Assert.Equal({"1", "2", "3"}, lines.Skip(10).Select(Function(x) x.Split(","c)(0)))
+        Assert.Equal({"1", "2", "3", "4"}, lines.Skip(10).Select(Function(x) x.Split(","c)(0)))
     End Sub
 
     <Fact>
@@ -305,7 +309,7 @@ Public Class ReplicationTests
         j.Add(dir, "", "b", "2")
         Dim k As New BatchJoiner(Site.Form, "rules")
         Assert.Contains("RowsCount", Assert.Throws(Of Exception)(Sub() k.Add(dir, "", "c", "3")).Message)
-        Assert.Contains(":", Assert.Throws(Of Exception)(Sub() k.Add(dir, "", "d", "3")).Message)
+        Assert.Contains("command", Assert.Throws(Of Exception)(Sub() k.Add(dir, "", "d", "3")).Message)
         Dim target As String = Path.Combine(dir, "joined.txt")
         Using AnswerFileDialog(target)
             j.Finish()
