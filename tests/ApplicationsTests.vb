@@ -123,20 +123,6 @@ Public Class ApplicationsTests
         Return Sql("master", "SELECT count(*) FROM sys.databases WHERE name=@p0", db).Rows(0)(0) = 1
     End Function
 
-    ''' <summary>Answers the next file dialog (Mono's own form) with a full path.</summary>
-    Private Shared Function FileAnswer(ByVal file As String) As Timer
-        Dim t As New Timer With {.Interval = 50}
-        AddHandler t.Tick, Sub()
-                               Dim f As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.Visible AndAlso x.GetType().Name = "DialogForm")
-                               If f Is Nothing Then Return
-                               t.Stop()
-                               f.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
-                               CType(f.AcceptButton, Button).PerformClick()
-                           End Sub
-        t.Start()
-        Return t
-    End Function
-
     ''' <summary>Holds or lets go the Ctrl key (an X key event to the main window).</summary>
     Private Sub Ctrl(ByVal down As Boolean)
         Process.Start(New ProcessStartInfo("xdotool", IIf(down, "keydown", "keyup") & " --window " & S.Form.Handle.ToInt64() & " Control_L") With {.UseShellExecute = False, .RedirectStandardError = True}).WaitForExit()
@@ -298,9 +284,8 @@ Public Class ApplicationsTests
         Item(f)
         Using d As New Dialogs
             d.ExpectMessage(DialogResult.Yes)
-            Using FileAnswer(zip)
-                S.Click("apps", "savedb")
-            End Using
+            d.ExpectFile(zip)
+            S.Click("apps", "savedb")
         End Using
         Using z As New ZipFile(zip)
             Assert.NotNull(z.GetEntry("Backup.bak"))
@@ -310,9 +295,8 @@ Public Class ApplicationsTests
         Using d As New Dialogs
             d.ExpectMessage(DialogResult.Yes)
             d.Expect(Of frmDatabaseDescription)(Sub(x) x.DialogResult = DialogResult.OK)
-            Using FileAnswer(zip)
-                S.Click("apps", "restoredb")
-            End Using
+            d.ExpectFile(zip)
+            S.Click("apps", "restoredb")
             Assert.Equal(0, d.Pending)
         End Using
         Assert.Equal(1, Sql(f, "SELECT count(*) FROM Data").Rows(0)(0))

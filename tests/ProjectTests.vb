@@ -111,20 +111,6 @@ Public Class ProjectTests
         d.Save(f)
     End Sub
 
-    ''' <summary>Answers the next file dialog (open or save) with the path given.</summary>
-    Private Shared Sub FileAnswer(ByVal file As String)
-        Dim t As New Timer With {.Interval = 50}
-        AddHandler t.Tick, Sub()
-                               Dim f As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.Visible AndAlso x.GetType().Name = "DialogForm")
-                               If f Is Nothing Then Return
-                               t.Stop()
-                               Dim d As Object = Field(f, "owner")
-                               CType(Field(d, "fileNameComboBox"), ComboBox).Text = file
-                               CType(Field(d, "openSaveButton"), Button).PerformClick()
-                           End Sub
-        t.Start()
-    End Sub
-
     Private Shared Function Field(ByVal o As Object, ByVal name As String) As Object
         Dim t As Type = o.GetType()
         Do Until t.GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance) IsNot Nothing
@@ -415,8 +401,9 @@ Public Class ProjectTests
         Assert.Equal("Extra", n.Text)
         Dim src As String = Path.Combine(S.Item("Paths", "New"), "readme.txt")
         File.WriteAllText(src, "hello")
-        FileAnswer(src)
-        S.Click("proj", "addfile")
+        Using New Dialogs().ExpectFile(src)
+            S.Click("proj", "addfile")
+        End Using
         Uploaded()
         Dim e As XElement = Server().Element("Files").Elements().Single(Function(x) CStr(x.Attribute("FileName")) = "readme.txt")
         Assert.Equal("Lang\Extra", CStr(e.Attribute("FilePath")))
@@ -430,8 +417,9 @@ Public Class ProjectTests
         Dim src As String = Path.Combine(S.Item("Paths", "New"), "Fakturační CZ 0042.xlsx")
         File.WriteAllText(src, "sheet")
         S.Node("Sales")
-        FileAnswer(src)
-        S.Click("proj", "addfile")
+        Using New Dialogs().ExpectFile(src)
+            S.Click("proj", "addfile")
+        End Using
         Uploaded()
         Dim t As XElement = Server().Element("Templates").Elements().Last()
         Assert.Equal({"Fakturacni", "Fakturacni.xlsx", "Sales", "1"}, {"TemplateCode", "FileName", "FilePath", "Actual"}.Select(Function(a) CStr(t.Attribute(a))))
@@ -439,8 +427,9 @@ Public Class ProjectTests
         src = Path.Combine(S.Item("Paths", "New"), "vwNew.sql")
         File.WriteAllText(src, "select 3")
         S.Node("Views")
-        FileAnswer(src)
-        S.Click("proj", "addfile")
+        Using New Dialogs().ExpectFile(src)
+            S.Click("proj", "addfile")
+        End Using
         Uploaded()
         Dim e As XElement = Server().Element("Scripts").Elements().Last()
         Assert.Equal({"vwNew", "Views", "Main\Views", "1"}, {"ScriptName", "Folder", "FilePath", "Actual"}.Select(Function(a) CStr(e.Attribute(a))))
@@ -459,7 +448,7 @@ Public Class ProjectTests
         S.Node("Main")
         Assert.True(Button("generate").Visible)
         Using d As New Dialogs
-            FileAnswer(out)
+            d.ExpectFile(out)
             d.ExpectMessage(DialogResult.No)
             S.Click("proj", "generate")
             S.Pump(2000, Function() d.Pending = 0)

@@ -69,13 +69,8 @@ Public Class ReplicationSite
         End Using
     End Sub
 
-    ''' <summary>
-    ''' Clicks the button and processes messages until the background job it starts has ended. The
-    ''' job's events reach the UI thread through the WinForms context, as under Application.Run (xunit
-    ''' sets its own context on the test thread, which would run them on the thread pool).
-    ''' </summary>
+    ''' <summary>Clicks the button and processes messages until the background job it starts has ended.</summary>
     Public Sub RunToEnd(ByVal tag As String)
-        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext)
         Dim bw As ComponentModel.BackgroundWorker = Site.Form.BackgroundWorker
         Site.Click("apps", tag)
         TestSite.Pump(30000, Function() Site.Form.BackgroundWorker IsNot bw)
@@ -244,22 +239,6 @@ Public Class ReplicationTests
         Assert.DoesNotContain("Uploading files", Site.LogText)
     End Sub
 
-    ''' <summary>Answers the next file dialog (Mono's form of a FileDialog) with the file name given.</summary>
-    Private Shared Function AnswerFileDialog(ByVal fileName As String) As Timer
-        Dim t As New Timer With {.Interval = 50}
-        AddHandler t.Tick, Sub()
-                               Dim f As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.Visible AndAlso x.GetType.Name = "DialogForm")
-                               If f Is Nothing Then Return
-                               t.Stop()
-                               Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-                               Dim fd As Object = f.GetType.GetField("owner", flags).GetValue(f)
-                               CType(GetType(FileDialog).GetField("fileNameComboBox", flags).GetValue(fd), ComboBox).Text = fileName
-                               CType(GetType(FileDialog).GetField("openSaveButton", flags).GetValue(fd), Button).PerformClick()
-                           End Sub
-        t.Start()
-        Return t
-    End Function
-
     <Fact>
     Public Sub OfflineLoadDataSavesTheBatchesThatJoinBatchMerges()
         OnlyActiveSource(6, "West")
@@ -274,7 +253,7 @@ Public Class ReplicationTests
         Assert.Equal(0, Sql(R.DbFile, "SELECT * FROM Animals WHERE SiteID=6").Rows.Count)
         Dim target As String = Path.Combine(Folder(Site.Name), "joined.txt")
         Site.Form.ListView.Items.Cast(Of ListViewItem).Single(Function(i) i.SubItems(1).Text = "006").Selected = True
-        Using AnswerFileDialog(target)
+        Using New Dialogs().ExpectFile(target)
             Site.Click("apps", "joinbatch")
         End Using
         Dim lines() As String = File.ReadAllLines(target)
@@ -311,7 +290,7 @@ Public Class ReplicationTests
         Assert.Contains("RowsCount", Assert.Throws(Of Exception)(Sub() k.Add(dir, "", "c", "3")).Message)
         Assert.Contains("command", Assert.Throws(Of Exception)(Sub() k.Add(dir, "", "d", "3")).Message)
         Dim target As String = Path.Combine(dir, "joined.txt")
-        Using AnswerFileDialog(target)
+        Using New Dialogs().ExpectFile(target)
             j.Finish()
         End Using
         Dim lines() As String = File.ReadAllLines(target)

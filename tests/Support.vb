@@ -116,6 +116,19 @@ Public Class Dialogs
         Return Me
     End Function
 
+    ''' <summary>The next file dialog (Mono's form of a FileDialog) is answered with the path given.</summary>
+    Public Function ExpectFile(ByVal file As String) As Dialogs
+        Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        pAnswers.Add(New KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form))(
+            Function(f) f.GetType().Name = "DialogForm",
+            Sub(f)
+                Dim fd As Object = f.GetType().GetField("owner", flags).GetValue(f)
+                CType(GetType(FileDialog).GetField("fileNameComboBox", flags).GetValue(fd), ComboBox).Text = file
+                CType(GetType(FileDialog).GetField("openSaveButton", flags).GetValue(fd), Button).PerformClick()
+            End Sub))
+        Return Me
+    End Function
+
     Public ReadOnly Property Pending As Integer
         Get
             Return pAnswers.Count
@@ -236,8 +249,13 @@ Public Class TestSite
         Next
     End Function
 
-    ''' <summary>Clicks the toolbar or context button with the plug-in's tag and button tag.</summary>
+    ''' <summary>
+    ''' Clicks the toolbar or context button with the plug-in's tag and button tag. Background jobs'
+    ''' events reach the UI thread through the WinForms context, as under Application.Run (xunit sets
+    ''' its own context on the test thread, which would run them on the thread pool).
+    ''' </summary>
     Public Sub Click(ByVal plugin As String, ByVal tag As String)
+        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext)
         Form.GetPlugin(plugin).HandleAction(BridaTia.Plugin.ActionTypes.StripButtonClick, tag)
         Pump(50)
     End Sub
