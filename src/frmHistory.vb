@@ -6,20 +6,6 @@ Public Class frmHistory
     Public Root As String
     Public Config As Config
 
-    Public Sub New()
-        InitializeComponent()
-        ' Plain dots stand in for the state images: red beta, green final, none blank.
-        Dim Keys() As String = {"red", "green", "none"}
-        Dim Colors() As Color = {Color.Red, Color.Green, Color.Transparent}
-        For i As Integer = 0 To 2
-            Dim B As New Bitmap(16, 16)
-            Using G As Graphics = Graphics.FromImage(B)
-                G.FillEllipse(New SolidBrush(Colors(i)), 3, 3, 10, 10)
-            End Using
-            ImageList1.Images.Add(Keys(i), B)
-        Next
-    End Sub
-
     Private Sub frmHistory_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         WindowHelper.SetCorners(Me)
     End Sub

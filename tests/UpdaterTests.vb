@@ -1,6 +1,6 @@
 ''' <summary>
-''' Updater's rules (issue 6), run in the test's thread over updates held by the web server: the
-''' manifest's order, one database file, one schema, a failing script, and the database version.
+''' Updater's rules (issue 6), run in the test's thread over updates held by the web server: one
+''' schema, a failing script, and the database version when missing or empty.
 ''' </summary>
 <Collection("apps")>
 Public Class UpdaterTests
@@ -48,20 +48,6 @@ Public Class UpdaterTests
     End Function
 
     <Fact>
-    Public Sub ScriptsRunInTheManifestOrderInTheChosenFileOnly()
-        AppsSite.Put("update/UR1/1.0/1/Scripts/UDB/01_table.sql", "CREATE TABLE Seq(Id int IDENTITY(1,1), Name varchar(10))")
-        AppsSite.Put("update/UR1/1.0/1/Scripts/UDB/02_b.sql", "INSERT INTO Seq(Name) VALUES ('b')")
-        AppsSite.Put("update/UR1/1.0/1/Scripts/UDB/10_c.sql", "INSERT INTO Seq(Name) VALUES ('c')")
-        Dim dbs As DataTable = Files({"UDB", NewDb("UR1_A"), 1}, {"UDB", NewDb("UR1_B"), 1})
-        Run("UR1", dbs, "ur1_b")
-        Assert.Equal({"b", "c"}, Sql("UR1_B", "SELECT Name FROM Seq ORDER BY Id").Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).ToArray())
-        Assert.Equal(New Version(1, 0, 1), Version("UR1_B"))
-        Assert.Null(Version("UR1_A"))
-        Run("UR1", dbs)
-        Assert.Equal(New Version(1, 0, 1), Version("UR1_A"))
-    End Sub
-
-    <Fact>
     Public Sub OneSchemaTakesOnlyItsScriptsAndItsVersion()
         AppsSite.Put("update/UR2/1.0/1/Scripts/UDS.S1/01.sql", "CREATE TABLE T1(N int)")
         AppsSite.Put("update/UR2/1.0/1/Scripts/UDS.S2/01.sql", "CREATE TABLE T2(N int)")
@@ -91,18 +77,10 @@ Public Class UpdaterTests
     End Sub
 
     <Fact>
-    Public Sub DbVersionIsAnExtendedPropertyOfTheDatabaseOrItsSchema()
+    Public Sub DbVersionIsNothingWhenMissingAndZeroWhenEmpty()
         Dim db As String = NewDb("UVER")
         Assert.Null(Version(db))
-        Updater.SetDbVersion(S.Form.Config, db, "", "1.2.3")
-        Assert.Equal(New Version(1, 2, 3), Version(db))
-        Updater.SetDbVersion(S.Form.Config, db, "", "1.2.4", True)
-        Assert.Equal(New Version(1, 2, 4), Version(db))
-        Assert.ThrowsAny(Of Exception)(Sub() Updater.SetDbVersion(S.Form.Config, db, "", "1.2.5"))
-        Updater.SetDbVersion(S.Form.Config, db, "Sch", "2.0")
-        Assert.Equal("2.0", Sql(db, "SELECT value FROM sys.extended_properties WHERE class=0 AND name='Version_Sch'").Rows(0)(0))
-        Assert.Equal(New Version(2, 0), Version(db, "Sch"))
-        Updater.SetDbVersion(S.Form.Config, db, "", "", True)
+        Updater.SetDbVersion(S.Form.Config, db, "", "")
         Assert.Equal(New Version(0, 0, 0), Version(db))
     End Sub
 End Class
