@@ -1,5 +1,4 @@
 Imports System.Data.SqlClient
-Imports System.IO
 
 ''' <summary>
 ''' First run: frmSQLSetup's connection test plus the database name. OK creates the database from
@@ -34,11 +33,8 @@ Public Class frmInstallWizard
                 con.Open()
                 con.ChangeDatabase("master")
                 If CInt(cmd.ExecuteScalar()) = 0 Then
-                    ' The new files go beside master's data file.
-                    cmd.CommandText = "SELECT physical_name FROM sys.database_files WHERE type=0"
-                    Dim Folder As String = Path.GetDirectoryName(CStr(cmd.ExecuteScalar()))
-                    cmd.CommandText = String.Format("CREATE DATABASE [{0}] ON (NAME={1}, FILENAME='{2}') LOG ON (NAME={3}, FILENAME='{4}')", _
-                        Db.Replace("]", "]]"), Db, Path.Combine(Folder, Db & ".mdf").Replace("'", "''"), Db & "_log", Path.Combine(Folder, Db & "_log.ldf").Replace("'", "''"))
+                    ' The server places the new files itself.
+                    cmd.CommandText = String.Format("CREATE DATABASE [{0}]", Db.Replace("]", "]]"))
                     cmd.ExecuteNonQuery()
                     con.Close()
                     Tools.ExecuteBatch(con, My.Resources.Resource.SqlDalroriaCreate, Db)

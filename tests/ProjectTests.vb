@@ -537,9 +537,9 @@ Public Class ProjectTests
     <Fact>
     Public Sub RunTestAndRunTestsShowTheTSQLtResults()
         Open(Script("Tests\Orders", "Refunds", "ps9"))
-        Sql(Db, "EXEC tSQLt.NewTestClass 'testOrders'")
-        Sql(Db, "CREATE PROCEDURE testOrders.testTotals AS EXEC tSQLt.AssertEquals 1, 1")
-        Sql(Db, "CREATE PROCEDURE testOrders.testRefunds AS EXEC tSQLt.Fail 'refund lost'")
+        Sql(Db, "CREATE SCHEMA testOrders")
+        Sql(Db, "CREATE PROCEDURE testOrders.testTotals AS SELECT 1")
+        Sql(Db, "CREATE PROCEDURE testOrders.testRefunds AS SELECT * FROM [refund lost]")
         Pick("Orders", "Totals")
         Using d As New Dialogs
             ChooseDb(d)

@@ -172,7 +172,7 @@ Public Class Engine
     Dim tc As New List(Of Boolean), cn = Conn ' opened first: it loads the schemas of a database just changed to
     Dim text = Translate(toks, Schemas, tc)
     Using k As New SqliteCommand(text, cn)
-      For Each v In toks.Where(Function(x) x.Kind = "V"c AndAlso Not x.Text.StartsWith("@@")).Select(Function(x) x.Text.ToLowerInvariant()).Distinct()
+      For Each v In toks.Where(Function(x) x.Kind = "V"c).Select(Function(x) x.Text.ToLowerInvariant()).Distinct()
         If Not Vars.ContainsKey(v) Then Throw New SqlError("Must declare the scalar variable """ & v & """.", 137)
         k.Parameters.Add(New SqliteParameter(v, ToDb(Vars(v))))
       Next
@@ -269,7 +269,7 @@ Public Class Engine
     End Try
   End Sub
 
-  ''' <summary>Runs statements; returns "R" on RETURN, "B" on BREAK, "" otherwise.</summary>
+  ''' <summary>Runs statements; returns "R" on RETURN, "" otherwise.</summary>
   Function ExecList(list As List(Of Stmt)) As String
     For Each s In list
       Dim r = Exec(s)
@@ -285,81 +285,24 @@ Public Class Engine
         If Truth(s.Cond) Then Return Exec(s.Body(0))
         If s.Other IsNot Nothing Then Return Exec(s.Other)
         Return ""
-      Case "W"
-        While Truth(s.Cond)
-          Dim r = Exec(s.Body(0))
-          If r = "R" Then Return r
-          If r = "B" Then Exit While
-        End While
-        Return ""
     End Select
     Dim t = s.Toks, u = t(0).Up, n1 = If(t.Count > 1, t(1).Up, "")
     Dim cols As List(Of Col) = Nothing, rows As List(Of Object()) = Nothing
     Select Case u
       Case "SELECT"
-        If t.Count > 2 AndAlso t(1).Kind = "V"c AndAlso t(2).Is("=") Then
-          ' SELECT @a = expr, @b = expr FROM ...: the last row's values go to the variables
-          Dim names As New List(Of String), q As New List(Of Tok), d = 0
-          For i = 0 To t.Count - 1
-            If t(i).Is("(") Then d += 1
-            If t(i).Is(")") Then d -= 1
-            If d = 0 AndAlso t(i).Kind = "V"c AndAlso i + 1 < t.Count AndAlso t(i + 1).Is("=") AndAlso t(i - 1).Is("SELECT", ",") Then
-              names.Add(t(i).Text.ToLowerInvariant()) : i += 1
-            Else
-              q.Add(t(i))
-            End If
-          Next
-          Query(q, cols, rows)
-          If rows.Count > 0 Then
-            For i = 0 To names.Count - 1
-              Vars(names(i)) = If(TypeOf rows.Last()(i) Is DBNull, Nothing, rows.Last()(i))
-            Next
-          End If
-        Else
-          Query(t, cols, rows)
-          Emit(cols, rows)
-        End If
+        Query(t, cols, rows)
+        Emit(cols, rows)
       Case "INSERT", "UPDATE", "DELETE"
         Dim n = Query(t, cols, rows)
         Out.Done(DoneTok(), &H11, If(u = "INSERT", &HC3, If(u = "UPDATE", &HC5, &HC4)), n)
-      Case "TRUNCATE"
-        Query(Lex("DELETE FROM").Concat(t.Skip(2)).ToList(), cols, rows)
       Case "CREATE" : Create(s)
       Case "ALTER" : Alter(s)
       Case "DROP" : Drop(t)
       Case "EXEC", "EXECUTE" : ExecProcStmt(t)
-      Case "DECLARE"
-        Dim i = 1
-        While i < t.Count
-          Dim name = t(i).Text.ToLowerInvariant(), d = 0, e = i + 1
-          While e < t.Count AndAlso Not (d = 0 AndAlso t(e).Is(",", "="))
-            If t(e).Is("(") Then d += 1
-            If t(e).Is(")") Then d -= 1
-            e += 1
-          End While
-          Vars(name) = Nothing
-          If e < t.Count AndAlso t(e).Is("=") Then
-            Dim f = Arg(t, e + 1)
-            Vars(name) = Eval(t.GetRange(e + 1, f - e - 1)) : e = f
-          End If
-          i = e + 1
-        End While
-      Case "SET"
-        If t(1).Kind = "V"c Then Vars(t(1).Text.ToLowerInvariant()) = Eval(t.GetRange(3, t.Count - 3))
-      Case "PRINT"
-        Out.Message(True, 0, 0, Str(Eval(t.GetRange(1, t.Count - 1))))
-      Case "RAISERROR"
-        Dim e = Arg(t, 2), f = Arg(t, e + 1)
-        Dim msg = Str(Eval(t.GetRange(2, e - 2))), sev = CInt(Eval(t.GetRange(e + 1, f - e - 1)))
-        If sev > 10 Then Throw New SqlError(msg)
-        Out.Message(True, 50000, 0, msg)
-      Case "THROW"
-        Dim e = Arg(t, 1), f = Arg(t, e + 1)
-        Throw New SqlError(Str(Eval(t.GetRange(e + 1, f - e - 1))), CInt(Eval(t.GetRange(1, e - 1))))
+      Case "SET" ' SET IDENTITY_INSERT: SQLite takes explicit values in an identity column anyway
       Case "RETURN"
         If t.Count > 1 Then ReturnValue = CInt(Eval(t.GetRange(1, t.Count - 1)))
         Return "R"
-      Case "BREAK" : Return "B"
       Case "BEGIN"
         If TranCount = 0 Then Run(Conn, "BEGIN")
         TranCount += 1
@@ -405,21 +348,15 @@ Public Class Engine
 
   Sub Create(s As Stmt)
     Dim t = s.Toks, i = 1
-    While t(i).Is("UNIQUE", "CLUSTERED", "NONCLUSTERED") : i += 1 : End While
     Dim what = t(i).Up
     Select Case what
       Case "DATABASE" : CreateDatabase(t)
       Case "SCHEMA"
         Run(Conn, "INSERT INTO __schemas VALUES(@p)", t(2).Text) : Schemas.Add(t(2).Text.ToLowerInvariant())
-      Case "PROC", "PROCEDURE" : SaveProc(s, False)
+      Case "PROC", "PROCEDURE" : SaveProc(s)
       Case "VIEW"
         Dim k = i + 1, name = NameAt(t, k)
         Run(Conn, "CREATE VIEW " & Translate(t.GetRange(i + 1, k - i - 1), Schemas) & " AS " & Translate(t.GetRange(k + 1, t.Count - k - 1), Schemas))
-      Case "INDEX"
-        ' CREATE [UNIQUE] INDEX name ON table (columns), without CLUSTERED, INCLUDE, WITH and ON filegroup
-        Dim e = Close(t, t.FindIndex(Function(x) x.Is("(")))
-        Dim q = t.GetRange(0, e + 1).Where(Function(x) Not x.Is("CLUSTERED", "NONCLUSTERED")).ToList()
-        Run(Conn, Translate(q, Schemas))
       Case "TABLE" : CreateTable(t)
       Case Else : Throw New SqlError("CREATE " & what & " is not supported by this server.")
     End Select
@@ -492,11 +429,6 @@ Public Class Engine
   Sub Alter(s As Stmt)
     Dim t = s.Toks, what = t(1).Up
     Select Case what
-      Case "PROC", "PROCEDURE" : SaveProc(s, True)
-      Case "VIEW"
-        Dim k = 2, name = NameAt(t, k)
-        Run(Conn, "DROP VIEW " & Translate(t.GetRange(2, k - 2), Schemas))
-        t(0) = New Tok("W"c, "CREATE") : Create(s)
       Case "DATABASE"
         Dim d = DbOf(t(2).Text), k = t.FindIndex(Function(x) x.Is("COMPATIBILITY_LEVEL"))
         If k > 0 Then
@@ -504,23 +436,7 @@ Public Class Engine
         ElseIf Not t.Exists(Function(x) x.Is("SINGLE_USER", "MULTI_USER")) Then
           Throw New SqlError("This ALTER DATABASE form is not supported by this server.")
         End If
-      Case "TABLE"
-        Dim i = 2, name = NameAt(t, i), tbl = Translate(t.GetRange(2, i - 2), Schemas)
-        Dim u = t(i).Up
-        If u = "ADD" Then
-          Dim k = i + 1
-          While k < t.Count
-            Dim f = Arg(t, k), c = t.GetRange(k, f - k)
-            k = f + 1
-            If c(0).Is("CONSTRAINT", "PRIMARY", "UNIQUE", "FOREIGN", "CHECK", "DEFAULT") Then Continue While
-            Dim id = False, seed = 1L, def = ColumnDef(c, id, seed)
-            If Not def.Exists(Function(x) x.Is("DEFAULT")) Then def = def.Where(Function(x, j) Not (x.Is("NOT") AndAlso j + 1 < def.Count AndAlso def(j + 1).Is("NULL")) AndAlso Not (x.Is("NULL") AndAlso j > 0 AndAlso def(j - 1).Is("NOT"))).ToList()
-            Run(Conn, "ALTER TABLE " & tbl & " ADD COLUMN " & Translate(def, Schemas))
-          End While
-        ElseIf u = "DROP" AndAlso t(i + 1).Is("COLUMN") Then
-          Run(Conn, "ALTER TABLE " & tbl & " DROP COLUMN " & Translate(t.GetRange(i + 2, 1), Schemas))
-        End If
-        ' ALTER COLUMN, constraints, ENABLE/DISABLE TRIGGER ALL: SQLite keeps no types, constraints or triggers to change here.
+      Case "TABLE" ' ENABLE/DISABLE TRIGGER ALL: SQLite keeps no triggers to change here.
       Case Else : Throw New SqlError("ALTER " & what & " is not supported by this server.")
     End Select
   End Sub
@@ -537,10 +453,6 @@ Public Class Engine
       Case "PROC", "PROCEDURE"
         Dim name = NameAt(t, i)
         If Run(Conn, "DELETE FROM __procs WHERE name=@p", name) = 0 AndAlso i = 2 Then Throw New SqlError("Cannot drop the procedure '" & name & "', because it does not exist or you do not have permission.", 3701)
-      Case "INDEX"
-        Run(Conn, "DROP INDEX " & If(i = 4, "IF EXISTS ", "") & Translate(t.GetRange(i, 1), Schemas))
-      Case "SCHEMA"
-        Run(Conn, "DELETE FROM __schemas WHERE name=@p", t(i).Text)
       Case Else
         Run(Conn, Translate(t, Schemas))
     End Select
@@ -548,22 +460,15 @@ Public Class Engine
 #End Region
 
 #Region " procedures "
-  Sub SaveProc(s As Stmt, replace As Boolean)
+  Sub SaveProc(s As Stmt)
     Dim i = 2, name = NameAt(s.Toks, i)
     Dim exists = CLng(Cmd(Conn, "SELECT count(*) FROM __procs WHERE name=@p", name).ExecuteScalar()) > 0
-    If exists AndAlso Not replace Then Throw New SqlError("There is already an object named '" & name & "' in the database.", 2714)
-    If Not exists AndAlso replace Then Throw New SqlError("Invalid object name '" & name & "'.", 208)
+    If exists Then Throw New SqlError("There is already an object named '" & name & "' in the database.", 2714)
     Run(Conn, "INSERT OR REPLACE INTO __procs VALUES(@p, @p1)", name, s.Raw)
   End Sub
 
   Sub ExecProcStmt(t As List(Of Tok))
-    Dim i = 1, rc As String = Nothing
-    If t(1).Is("(") Then
-      Dim e = Close(t, 1)
-      ExecBatch(Str(Eval(t.GetRange(2, e - 2))), New Dictionary(Of String, Object))
-      Return
-    End If
-    If t(1).Kind = "V"c AndAlso t.Count > 2 AndAlso t(2).Is("=") Then rc = t(1).Text.ToLowerInvariant() : i = 3
+    Dim i = 1
     Dim name = NameAt(t, i)
     Dim pos As New List(Of Object), named As New Dictionary(Of String, Object)
     While i < t.Count
@@ -576,8 +481,7 @@ Public Class Engine
         pos.Add(Eval(a))
       End If
     End While
-    Dim r = CallProc(name, pos, named)
-    If rc IsNot Nothing Then Vars(rc) = r
+    CallProc(name, pos, named)
   End Sub
 
   ''' <summary>Runs a system procedure or a stored one with its arguments; returns its return value.</summary>
@@ -585,7 +489,7 @@ Public Class Engine
     Select Case name.ToLowerInvariant()
       Case "sp_executesql"
         ExecBatch(Str(pos(0)), named) : Return 0
-      Case "sp_addextendedproperty", "sp_updateextendedproperty", "sp_dropextendedproperty"
+      Case "sp_addextendedproperty", "sp_updateextendedproperty"
         Dim p = ArgsOf(pos, named, "@name", "@value", "@level0type", "@level0name", "@level1type", "@level1name", "@level2type", "@level2name")
         Dim target = String.Join(".", p.Skip(2).Where(Function(x) x IsNot Nothing).Select(Function(x) Str(x)))
         Dim cls = If(target = "", 0, 1), pn = Str(p(0))
@@ -595,11 +499,7 @@ Public Class Engine
           Run(Conn, "INSERT INTO __props VALUES(@p, @p1, @p2, @p3)", cls, pn, target, p(1))
         Else
           If Not has Then Throw New SqlError("Property cannot be updated or deleted. Property '" & pn & "' does not exist for 'object specified'.", 15217)
-          If name.ToLowerInvariant().StartsWith("sp_drop") Then
-            Run(Conn, "DELETE FROM __props WHERE class=@p AND name=@p1 AND target=@p2", cls, pn, target)
-          Else
-            Run(Conn, "UPDATE __props SET value=@p3 WHERE class=@p AND name=@p1 AND target=@p2", cls, pn, target, p(1))
-          End If
+          Run(Conn, "UPDATE __props SET value=@p3 WHERE class=@p AND name=@p1 AND target=@p2", cls, pn, target, p(1))
         End If
         Return 0
       Case "xp_msver"
@@ -617,14 +517,6 @@ Public Class Engine
         SaveDb(d, True) : Return 0
       Case "sp_depends" : Depends(Str(ArgsOf(pos, named, "@objname")(0))) : Return 0
       Case "tsqlt.run" : TestRun(Str(ArgsOf(pos, named, "@testname")(0))) : Return 0
-      Case "tsqlt.newtestclass"
-        Dim cls = Str(ArgsOf(pos, named, "@classname")(0))
-        Run(Conn, "INSERT OR IGNORE INTO __schemas VALUES(@p)", cls) : Schemas.Add(cls.ToLowerInvariant()) : Return 0
-      Case "tsqlt.fail" : Throw New SqlError(Str(ArgsOf(pos, named, "@message0")(0)))
-      Case "tsqlt.assertequals"
-        Dim p = ArgsOf(pos, named, "@expected", "@actual", "@message")
-        If Not Object.Equals(If(p(0) Is Nothing, Nothing, Str(p(0))), If(p(1) Is Nothing, Nothing, Str(p(1)))) Then Throw New SqlError(Str(p(2)) & " Expected: <" & Str(p(0)) & "> but was: <" & Str(p(1)) & ">")
-        Return 0
     End Select
     Dim body = Cmd(Conn, "SELECT body FROM __procs WHERE name=@p", name).ExecuteScalar()
     If body Is Nothing OrElse TypeOf body Is DBNull Then Throw New SqlError("Could not find stored procedure '" & name & "'.", 2812)

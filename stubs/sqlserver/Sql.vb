@@ -31,9 +31,9 @@ Public Class Tok
   End Function
 End Class
 
-''' <summary>A parsed statement: a plain one (Toks), a block, IF/ELSE or WHILE.</summary>
+''' <summary>A parsed statement: a plain one (Toks), a block or IF/ELSE.</summary>
 Public Class Stmt
-  Public Kind As String ' S simple, B block, I if, W while
+  Public Kind As String ' S simple, B block, I if
   Public Toks As List(Of Tok)
   Public Cond As List(Of Tok)
   Public Body As New List(Of Stmt)
@@ -42,7 +42,7 @@ Public Class Stmt
 End Class
 
 Public Module Sql
-  Public ReadOnly Starts As New HashSet(Of String)(Split("SELECT INSERT UPDATE DELETE CREATE ALTER DROP EXEC EXECUTE DECLARE SET PRINT IF BEGIN END RETURN WHILE ELSE TRUNCATE USE BACKUP RESTORE DBCC RAISERROR COMMIT ROLLBACK BREAK CONTINUE"))
+  Public ReadOnly Starts As New HashSet(Of String)(Split("SELECT INSERT UPDATE DELETE CREATE ALTER DROP EXEC EXECUTE SET IF BEGIN END RETURN ELSE USE BACKUP RESTORE DBCC COMMIT ROLLBACK"))
 
   ' Words SQLite reserves that T-SQL lets name a column
   ReadOnly SqliteWords As New HashSet(Of String)(Split("LIMIT OFFSET GLOB REGEXP NOTNULL INDEXED RETURNING NOTHING VACUUM PRAGMA ATTACH DETACH"))
@@ -111,12 +111,12 @@ Public Module Sql
   Function ParseOne(t As List(Of Tok), ByRef i As Integer, src As String) As Stmt
     Dim s As New Stmt With {.Kind = "S"}
     Dim u = t(i).Up, nx = If(i + 1 < t.Count, t(i + 1).Up, "")
-    If u = "IF" OrElse u = "WHILE" Then
-      s.Kind = u(0) : i += 1
+    If u = "IF" Then
+      s.Kind = "I" : i += 1
       s.Cond = Scan(t, i, "IF")
       s.Body.Add(ParseOne(t, i, src))
       While i < t.Count AndAlso t(i).Is(";") : i += 1 : End While
-      If u = "IF" AndAlso i < t.Count AndAlso t(i).Up = "ELSE" Then i += 1 : s.Other = ParseOne(t, i, src)
+      If i < t.Count AndAlso t(i).Up = "ELSE" Then i += 1 : s.Other = ParseOne(t, i, src)
       Return s
     End If
     If u = "BEGIN" AndAlso nx <> "TRAN" AndAlso nx <> "TRANSACTION" Then
@@ -127,7 +127,7 @@ Public Module Sql
       i += 1
       Return s
     End If
-    If (u = "CREATE" OrElse u = "ALTER") AndAlso (nx.StartsWith("PROC") OrElse nx = "VIEW" OrElse nx = "TRIGGER" OrElse nx = "FUNCTION") Then
+    If u = "CREATE" AndAlso (nx.StartsWith("PROC") OrElse nx = "VIEW" OrElse nx = "TRIGGER" OrElse nx = "FUNCTION") Then
       s.Raw = src.Substring(t(i).Pos)
       s.Toks = t.GetRange(i, t.Count - i) : i = t.Count
       Return s
@@ -156,7 +156,7 @@ Public Module Sql
           (u = "SELECT" AndAlso (prev = "UNION" OrElse prev = "ALL" OrElse prev = "EXCEPT" OrElse prev = "INTERSECT" OrElse prev = "FOR" OrElse (first = "INSERT" AndAlso Not sawSelect))) OrElse
           (u = "SET" AndAlso ((first = "UPDATE" AndAlso Not sawSet) OrElse first = "ALTER")) OrElse
           (first = "INSERT" AndAlso (u = "EXEC" OrElse u = "EXECUTE") AndAlso Not sawSelect) OrElse
-          (first = "ALTER" AndAlso (u = "ROLLBACK" OrElse (u = "ALTER" AndAlso nx = "COLUMN") OrElse (u = "DROP" AndAlso (nx = "COLUMN" OrElse nx = "CONSTRAINT")))) OrElse
+          (first = "ALTER" AndAlso u = "ROLLBACK") OrElse
           (first = "BACKUP" OrElse first = "RESTORE") AndAlso u = "ROLLBACK"
         If Not cont Then Exit While
         If u = "SET" Then sawSet = True
@@ -191,7 +191,7 @@ Public Module Sql
 
   ''' <summary>
   ''' Rewrites one statement's tokens to SQLite: schema names, catalog views, functions, CONVERT,
-  ''' CAST, + on strings, TOP, DELETE/INSERT without FROM/INTO, table hints. textCols gets,
+  ''' CAST, + on strings, DELETE/INSERT without FROM/INTO, table hints. textCols gets,
   ''' for a SELECT, which output columns were converted to text.
   ''' </summary>
   Function Translate(src As List(Of Tok), schemas As ICollection(Of String), Optional textCols As List(Of Boolean) = Nothing) As String
@@ -220,12 +220,6 @@ Public Module Sql
       If i >= t.Count Then Exit For
       Dim u = t(i).Up, nx = If(i + 1 < t.Count, t(i + 1), New Tok("P"c, ""))
       If SqliteWords.Contains(u) Then t(i) = New Tok("Q"c, t(i).Text) : Continue For
-      If t(i).Kind = "V"c AndAlso t(i).Text.StartsWith("@@") Then
-        Select Case t(i).Text.ToUpperInvariant()
-          Case "@@IDENTITY" : t(i) = New Tok("W"c, "last_insert_rowid()")
-          Case "@@ROWCOUNT" : t(i) = New Tok("W"c, "changes()")
-        End Select
-      End If
       If Not nx.Is("(") Then
         If (u = "DELETE" AndAlso i = 0 AndAlso nx.Up <> "FROM") Then t.Insert(i + 1, New Tok("W"c, "FROM"))
         If (u = "INSERT" AndAlso i = 0 AndAlso nx.Up <> "INTO") Then t.Insert(i + 1, New Tok("W"c, "INTO"))
@@ -235,7 +229,6 @@ Public Module Sql
         Case "ISNULL" : t(i) = New Tok("W"c, "ifnull")
         Case "LEN" : t(i) = New Tok("W"c, "length")
         Case "GETDATE" : t(i) = New Tok("W"c, "strftime('%Y-%m-%d %H:%M:%f','now','localtime')") : t.RemoveRange(i + 1, 2)
-        Case "SCOPE_IDENTITY" : t(i) = New Tok("W"c, "last_insert_rowid")
         Case "LEFT", "RIGHT" : t(i) = New Tok("W"c, "t" & u.ToLowerInvariant())
         Case "WITH" : If i > 0 AndAlso t(i - 1).IsName Then t.RemoveRange(i, Close(t, i + 1) - i + 1) : i -= 1
         Case "CONVERT"
@@ -266,7 +259,6 @@ Public Module Sql
       End If
     Next
     Plus(t)
-    Top(t, 0)
     If textCols IsNot Nothing AndAlso t.Count > 0 AndAlso t(0).Up = "SELECT" Then
       Dim d = 0, startItem = True
       For i = 1 To t.Count - 1
@@ -282,7 +274,7 @@ Public Module Sql
 
   ''' <summary>Binary + becomes tplus(a, b), which joins strings and adds numbers as T-SQL does.</summary>
   Sub Plus(t As List(Of Tok))
-    Dim stops = New HashSet(Of String)(Split("SELECT WHERE AND OR NOT ON AS WHEN THEN ELSE SET FROM BY HAVING VALUES RETURN PRINT IF IN IS LIKE BETWEEN DISTINCT TOP = < > <= >= <> != , ( ) ;"))
+    Dim stops = New HashSet(Of String)(Split("SELECT WHERE AND OR NOT ON AS WHEN THEN ELSE SET FROM BY HAVING VALUES RETURN IF IN IS LIKE BETWEEN DISTINCT = < > <= >= <> != , ( ) ;"))
     Dim i = 0
     While i < t.Count - 2
       i += 1
@@ -336,26 +328,5 @@ Public Module Sql
       t.Insert(a, New Tok("P"c, "(")) : t.Insert(a, New Tok("W"c, "tplus"))
       i += 2
     End While
-  End Sub
-
-  ''' <summary>SELECT TOP n ... -> SELECT ... LIMIT n, for each SELECT at its own depth.</summary>
-  Sub Top(t As List(Of Tok), from As Integer)
-    For i = t.Count - 2 To from Step -1
-      If t(i).Up = "SELECT" AndAlso t(i + 1).Up = "TOP" Then
-        Dim n As List(Of Tok), k = i + 2
-        If t(k).Is("(") Then n = t.GetRange(k, Close(t, k) - k + 1) Else n = t.GetRange(k, 1)
-        t.RemoveRange(i + 1, 1 + n.Count)
-        If i + 1 < t.Count AndAlso t(i + 1).Up = "PERCENT" Then t.RemoveAt(i + 1) : Continue For
-        Dim d = 0, e = i + 1
-        While e < t.Count
-          If t(e).Is("(") Then d += 1
-          If t(e).Is(")") Then d -= 1 : If d < 0 Then Exit While
-          If d = 0 AndAlso t(e).Is("UNION") Then Exit While
-          e += 1
-        End While
-        n.Insert(0, New Tok("W"c, "LIMIT"))
-        t.InsertRange(e, n)
-      End If
-    Next
   End Sub
 End Module

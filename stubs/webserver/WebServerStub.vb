@@ -2,6 +2,15 @@
 ' downloads and Xml/ProjectService.asmx (SOAP 1.1), every answer computed from a data folder.
 ' The licence pages always refuse. Listens on 127.0.0.1 only.
 ' Usage: WebServerStub.exe port dataFolder
+' The data folder holds:
+'   sites.xml      <Sites><Site SiteID=".." .../></Sites>: the data sources (all attributes are passed on)
+'   projects.xml   <Projects LastCheckID><Application ApplicationCode ApplicationName><Version ApplicationVersion
+'                  LatestBeta LatestFinal CanBuild>, in it Templates/Template, Scripts/Script, Files/File (FileNameUID,
+'                  FileName, FileUID, Version, Actual, Beta/FinalFlag, Beta/FinalBuild, Enabled, CheckID/Owner/Date,
+'                  one Rev per upload) and Databases/Database; Batch elements for batch uploads not yet confirmed
+'   contacts.xml   the contacts sent; uploads/UID.part: uploads in progress
+'   files/Templates|Scripts|Files/UID.zip, files/data/Db/Db_Site_Batch.zip (replication batches),
+'   files/Custom/Site_NNNN.zip (a site's custom script); update/App/Ver/N/Templates|Files|Scripts/Db|Languages (builds)
 Imports System.Net
 Imports ICSharpCode.SharpZipLib.Zip
 Imports <xmlns:soap="http://schemas.xmlsoap.org/soap/envelope/">
@@ -208,7 +217,7 @@ Module WebServerStub
         Dim Echo As XElement = If(Op.StartsWith("New") OrElse Op.EndsWith("Upload"), Arg, Nothing)
         Select Case Op
             Case "GetProjects"
-                Result = <Projects><%= From A In St.Root.<Application> Select <Application><%= A.Attributes %><%= From P In A.<Version> Select <Version><%= P.Attributes %></Version> %></Application> %></Projects>
+                Result = <Projects><%= From A In St.Root.<Application> Select <Application><%= A.Attributes %><%= From P In A.<Version> Select <Version LatestBeta=<%= Val(P.@LatestBeta) %> LatestFinal=<%= Val(P.@LatestFinal) %>><%= P.Attributes.Where(Function(X) Not X.Name.LocalName.StartsWith("Latest")) %></Version> %></Application> %></Projects>
             Case "GetFiles"
                 Dim P As XElement = Project(St, C)
                 Result = New XElement("Project", From S In {"Templates", "Scripts", "Files", "Databases"} Select New XElement(S, From E In P.Elements(S).Elements Select New XElement(E.Name, E.Attributes)))
@@ -277,10 +286,11 @@ Module WebServerStub
                     Section(Project(St, I), Op.Substring(3)).Add(E)
                 Next
             Case "PrepareUpload"
-                Dim Uid As String = Guid.NewGuid.ToString
+                ' The same file (name and content) gets the same UID, so the answer says how much of it is held.
+                Dim Uid As String = New Guid(System.Security.Cryptography.MD5.Create.ComputeHash(Text.Encoding.UTF8.GetBytes(V(Echo, "FileNameUID") & V(Echo, "FileMD5")))).ToString
                 SetV(Echo, "FileUID", Uid)
-                SetV(Echo, "UploadSize", 0)
-                File.WriteAllBytes(Part(Uid), {})
+                If Not File.Exists(Part(Uid)) Then File.WriteAllBytes(Part(Uid), {})
+                SetV(Echo, "UploadSize", New FileInfo(Part(Uid)).Length)
             Case "UploadData"
                 Dim B() As Byte = Convert.FromBase64String(V(C, "Data"))
                 Using S As New FileStream(Part(V(C, "UID")), FileMode.Append)

@@ -10,14 +10,12 @@ Namespace Microsoft.Web.Services3
         Inherits SoapHttpClientProtocol
 
         Private pToken As Security.Tokens.UsernameToken
-        Private pPolicy As Design.Policy
 
         Public Sub SetClientCredential(Of T As Security.Tokens.UsernameToken)(ByVal token As T)
             pToken = token
         End Sub
 
         Public Sub SetPolicy(ByVal policy As Design.Policy)
-            pPolicy = policy
         End Sub
 
         Protected Overrides Function GetWebRequest(ByVal uri As Uri) As WebRequest
@@ -36,20 +34,16 @@ End Namespace
 Namespace Microsoft.Web.Services3.Security.Tokens
 
     Public Enum PasswordOption
-        SendNone
         SendHashed
-        SendPlainText
     End Enum
 
     Public Class UsernameToken
         Public ReadOnly Property Username As String
         Public ReadOnly Property Password As String
-        Public ReadOnly Property PasswordOption As PasswordOption
 
         Public Sub New(ByVal username As String, ByVal password As String, ByVal passwordOption As PasswordOption)
             Me.Username = username
             Me.Password = password
-            Me.PasswordOption = passwordOption
         End Sub
     End Class
 
