@@ -2236,7 +2236,7 @@ Public Class ProjectManager
                 aFolders.Add(LocalFolder & "\Scalar functions")
                 aFolders.Add(LocalFolder & "\Views")
                 aFolders.Add(LocalFolder & "\Functions")
-                aFolders.Add(LocalFolder & "\Stored Procedures")
+                aFolders.Add(LocalFolder & "\Stored procedures")
             Else
                 aFolders.Add(aFolder)
             End If

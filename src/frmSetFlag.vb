@@ -14,29 +14,29 @@ Public Class frmSetFlag
 
     Private Sub btnSetBeta_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSetBeta.Click
         Operation = Operations.SetBeta
-        ' Hide, not Close, so the caller can still read Operation and Parameter after the dialog
-        ' returns.
-        Me.Hide()
+        ' Setting DialogResult ends the modal dialog by hiding the form, not disposing it, so the
+        ' caller can still read Operation and Parameter after the dialog returns.
+        Me.DialogResult = Windows.Forms.DialogResult.OK
     End Sub
 
     Private Sub btnSetFinal_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSetFinal.Click
         Operation = Operations.SetFinal
-        Me.Hide()
+        Me.DialogResult = Windows.Forms.DialogResult.OK
     End Sub
 
     Private Sub btnClearBeta_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClearBeta.Click
         Operation = Operations.ClearBeta
-        Me.Hide()
+        Me.DialogResult = Windows.Forms.DialogResult.OK
     End Sub
 
     Private Sub btnClearFinal_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClearFinal.Click
         Operation = Operations.ClearFinal
-        Me.Hide()
+        Me.DialogResult = Windows.Forms.DialogResult.OK
     End Sub
 
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel2.Click, btnCancel1.Click
         Operation = Operations.Cancel
-        Me.Hide()
+        Me.DialogResult = Windows.Forms.DialogResult.Cancel
     End Sub
 
     ''' <summary>

@@ -340,6 +340,7 @@ Public Class ProjectTests
         End Using
         Assert.Equal({"3", "0"}, {CStr(Server("ps1").Attribute("BetaFlag")), CStr(Server("ps2").Attribute("BetaFlag"))})
         Assert.False(S.Form.StopEvents)
+        Assert.True(S.Form.Enabled)
         Using d As New Dialogs
             d.Expect(Of frmSetFlag)(Sub(f)
                                         f.rbSet2.Checked = True
@@ -444,6 +445,7 @@ Public Class ProjectTests
         Local("Scripts\Main\Functions\fnB.sql", "-- fnB")
         Local("Scripts\Main\Functions\build_order.sql", "fnB" & vbCrLf & "fnA")
         Local("Scripts\Main\Tables\T.sql", "-- table")
+        Local("Scripts\Main\Stored procedures\spA.sql", "-- spA")
         Dim out As String = Path.Combine(S.Item("Paths", "New"), "gen" & Guid.NewGuid.ToString("N") & ".sql")
         S.Node("Main")
         Assert.True(Button("generate").Visible)
@@ -455,13 +457,13 @@ Public Class ProjectTests
         End Using
         Dim text As String = File.ReadAllText(out).Replace(vbCrLf, vbLf)
         Assert.Equal(&HEF, File.ReadAllBytes(out)(0))
-        Assert.True(text.IndexOf("-- fnB") < text.IndexOf("-- fnA") AndAlso text.IndexOf("CREATE VIEW vwA") < text.IndexOf("-- fnB"))
+        Assert.True(text.IndexOf("-- fnB") < text.IndexOf("-- fnA") AndAlso text.IndexOf("CREATE VIEW vwA") < text.IndexOf("-- fnB") AndAlso text.IndexOf("-- fnA") < text.IndexOf("-- spA"))
         Assert.Contains("_old.sql" & vbLf & "/    skipped", text)
         Assert.DoesNotContain("-- table", text)
         Assert.DoesNotContain("build_order", text)
         Assert.Contains("-- fnA" & vbLf & "GO", text)
         Assert.EndsWith("--done" & vbLf, text)
-        Assert.Contains("files count:" & vbTab & "4", S.LogText)
+        Assert.Contains("files count:" & vbTab & "5", S.LogText)
     End Sub
 
     <Fact>
