@@ -1133,6 +1133,7 @@ Public Class Applications
                 .Parameters.Add("@Enabled", SqlDbType.Bit).Value = Value
                 .Connection.Open()
                 .ExecuteNonQuery()
+                DalroriaLanguages = LoadLanguages()
                 Return True
             End With
         Catch ex As Exception
@@ -1175,6 +1176,7 @@ Public Class Applications
                 Else
                     .SourcePath = Path
                 End If
+                .AppCode = AppCode
                 .TemplatePath = Parent.Config.TemplatePath.ToLower.Replace("%appcode%", AppCode)
                 .ApplicationPath = Parent.Config.ApplicationPath.ToLower.Replace("%appcode%", AppCode)
 
@@ -1332,7 +1334,7 @@ Public Class Applications
                 tmp = My.Resources.Resource.LogDownloading & " " & LngApp & " " & LngCode
                 Parent.Log.WriteLine(tmp, ILogWriter.LineStyle.Proggress, -1, False, False)
 
-                If File.Exists(Path & "\Languages\" & FileNam & ".zip") Then
+                If File.Exists(Path & "\Files\" & FileNam & ".zip") Then
                     Parent.Log.WriteLine(tmp & vbTab & My.Resources.Resource.LogAlreadyExists, ILogWriter.LineStyle.Proggress, -2, True, False)
                 Else
                     Parent.Log.WriteLine(tmp, ILogWriter.LineStyle.Proggress, -2, True, False)

@@ -419,7 +419,7 @@ Public Class MainForm
       Case Else
         s = ""
     End Select
-    If Config.DownloadFiles AndAlso Path <> "" Then Path = "#save#"
+    If Config.DownloadFiles Then Path = "#save#"
 
     If String.IsNullOrEmpty(id) Then
       id = s

@@ -3,13 +3,15 @@ Imports System.IO
 Imports System.Data.SqlClient
 
 ''' <summary>
-''' Installs an application update from the /Build document of update.aspx: templates, files,
+''' Installs an application update from the /Build document of update.aspx: templates (then, as
+''' ProjectManager's synchronize, the unlisted ones deleted and the listed ones registered), files,
 ''' database scripts (then the database version) and languages, each downloaded from SourcePath.
 ''' </summary>
 Public Class Updater
     Inherits BackgroundProcess
 
     Public XmlDoc As XmlDocument
+    Public AppCode As String
     Public SourcePath As String
     Public TemplatePath As String
     Public ApplicationPath As String
@@ -33,8 +35,11 @@ Public Class Updater
 
     Public Overrides Sub Start(ByRef BW As System.ComponentModel.BackgroundWorker)
         MyBase.Start(BW)
-        Dim Templates As Integer = 0, Files As Integer = 0, Dbs As Integer = 0
-        If pTemplates Then Templates = InstallFiles("/Build/Templates/Template", "templates", TemplatePath, My.Resources.Resource.LogTemplatesUpdate, My.Resources.Resource.LogMissingTemplateFolder)
+        Dim Templates As Integer = 0, Files As Integer = 0, Dbs As Integer = 0, Deleted As Integer = 0
+        If pTemplates Then
+            Templates = InstallFiles("/Build/Templates/Template", "templates", TemplatePath, My.Resources.Resource.LogTemplatesUpdate, My.Resources.Resource.LogMissingTemplateFolder)
+            Deleted = SyncTemplates()
+        End If
         If pFiles Then Files = InstallFiles("/Build/Files/File", "files", ApplicationPath, My.Resources.Resource.LogFilesUpdate, My.Resources.Resource.LogApplicationFolderMissing)
         If pDatabases Then Dbs = UpdateDatabases()
         If pLanguages Then UpdateLanguages()
@@ -42,6 +47,7 @@ Public Class Updater
         Progress("", ILogWriter.LineStyle.Description)
         Progress(My.Resources.Resource.LogSumarize, ILogWriter.LineStyle.Title)
         Progress(My.Resources.Resource.LogTemplatesCount & vbTab & Templates, ILogWriter.LineStyle.Description)
+        Progress(My.Resources.Resource.LogDeletedCount & vbTab & Deleted, ILogWriter.LineStyle.Description)
         Progress(My.Resources.Resource.LogFilesCount & vbTab & Files, ILogWriter.LineStyle.Description)
         Progress(My.Resources.Resource.LogDbCount & vbTab & Dbs, ILogWriter.LineStyle.Description)
         Progress(My.Resources.Resource.LogNewCount & vbTab & pNew, ILogWriter.LineStyle.Description)
@@ -75,6 +81,54 @@ Public Class Updater
                 Failure(ex.Message)
             End Try
         Next
+        Return Count
+    End Function
+
+    ''' <summary>
+    ''' As ProjectManager's synchronize does: deletes the files below TemplatePath that the update
+    ''' no longer lists, then replaces the application's Templates rows with the listed templates.
+    ''' Returns how many files were deleted.
+    ''' </summary>
+    Private Function SyncTemplates() As Integer
+        Dim Count As Integer = 0
+        If Not Directory.Exists(TemplatePath) Then Return 0
+        Dim Redundant As New List(Of FileInfo)
+        ProjectManager.FindRedundantFiles(TemplatePath, New DirectoryInfo(TemplatePath), XmlDoc.SelectSingleNode("/Build/Templates"), Redundant)
+        For Each F As FileInfo In Redundant
+            Dim Msg As String = My.Resources.Resource.LogTemplateDeleting & " " & F.FullName
+            Try
+                F.Delete()
+                Progress(Msg & vbTab & My.Resources.Resource.LodDeleted, ILogWriter.LineStyle.Proggress)
+                Count += 1
+            Catch ex As Exception
+                Failure(Msg & vbTab & My.Resources.Resource.LogUnableDeleted & " " & ex.Message)
+            End Try
+        Next
+        With pConfig.SqlCommand
+            Try
+                .Connection.Open()
+                .CommandText = "DELETE Templates WHERE ApplicationCode=@App"
+                .Parameters.AddWithValue("@App", AppCode)
+                .ExecuteNonQuery()
+                .CommandText = "INSERT INTO Templates(ApplicationCode,Folder,TemplateCode,Language,Version,FileName,FileNameUID) VALUES (@App,@Folder,@Code,'CZ',@Version,@FileName,@UID)"
+                For Each Node As XmlNode In XmlDoc.SelectNodes("/Build/Templates/Template")
+                    Dim FileName As String = Node.Attributes("FileName").Value
+                    Progress(My.Resources.Resource.LogTemplateReristration & " " & FileName, ILogWriter.LineStyle.Proggress)
+                    .Parameters.Clear()
+                    .Parameters.AddWithValue("@App", AppCode)
+                    .Parameters.AddWithValue("@Folder", Path.Combine(TemplatePath, Node.Attributes("FilePath").Value))
+                    .Parameters.AddWithValue("@Code", Path.GetFileNameWithoutExtension(FileName))
+                    .Parameters.AddWithValue("@Version", XmlDoc.DocumentElement.GetAttribute("Version"))
+                    .Parameters.AddWithValue("@FileName", FileName)
+                    .Parameters.AddWithValue("@UID", Node.Attributes("FileUID").Value)
+                    .ExecuteNonQuery()
+                Next
+            Catch ex As Exception
+                Failure(ex.Message)
+            Finally
+                .Connection.Close()
+            End Try
+        End With
         Return Count
     End Function
 

@@ -192,6 +192,8 @@ Public Class ApplicationsTests
         Dim enabled = Function() Sql(S.Name, "SELECT AppCode FROM Languages WHERE LngCode='EN' AND Enabled=1 ORDER BY AppCode").Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).ToArray()
         Item("EN").Checked = True
         Assert.Equal({"APX", "KRN"}, enabled())
+        Sel("APX", "LNG")
+        Assert.True(Item("EN").Checked)
         Item("EN").Checked = False
         Assert.Empty(enabled())
     End Sub
@@ -327,14 +329,26 @@ Public Class ApplicationsTests
         Item(f)
         S.Click("apps", "forceinsert")
         Assert.Equal("1", Prop(f, "ForceInsertMode"))
-        Item(f)
+        Assert.Equal("user_edit", Item(f).ImageKey)
         S.Click("apps", "forceinsert")
         Assert.Equal("0", Prop(f, "ForceInsertMode"))
+        Assert.Equal("", Item(f).ImageKey)
+    End Sub
+
+    <Fact>
+    Public Sub FileListShowsDataAndLogSizes()
+        Dim f As String = AddFile("APX", "APXDB", "sizes")
+        File.WriteAllBytes(CStr(Sql(f, "SELECT physical_name FROM sys.database_files WHERE type=1").Rows(0)(0)), New Byte(3 * 1024 * 1024 - 1) {})
+        S.Click("apps", "reload")
+        Assert.Equal({" 0 MB", " 3 MB"}, {Item(f).SubItems(6).Text, Item(f).SubItems(7).Text})
     End Sub
 
     <Fact>
     Public Sub UpdateInstallsTemplatesFilesScriptsLanguagesThenTheCustomScript()
         Dim f As String = AddFile("APX", "APXUPD", "update")
+        Dim old As String = Path.Combine(S.Item("Paths", "Templates"), "sub", "old.txt")
+        Directory.CreateDirectory(Path.GetDirectoryName(old))
+        File.WriteAllText(old, "no longer listed")
         Sel("APX")
         Using d As New Dialogs
             d.ExpectMessage(DialogResult.Yes).ExpectMessage(DialogResult.Yes)
@@ -342,6 +356,9 @@ Public Class ApplicationsTests
             WaitUpdate(d)
         End Using
         Assert.True(File.Exists(Path.Combine(S.Item("Paths", "Templates"), "sub", "t1.txt")), S.LogText)
+        Assert.False(File.Exists(old))
+        Assert.Contains(BridaTia.My.Resources.Resource.LogDeletedCount & vbTab & "1", S.LogText)
+        Assert.Equal("t1.txt", Sql(S.Name, "SELECT FileName FROM Templates WHERE ApplicationCode='APX'").Rows(0)(0))
         Assert.Equal("file", File.ReadAllText(Path.Combine(S.Item("Paths", "Application"), "app.txt")))
         Assert.Equal({"second", "third"}, Sql(f, "SELECT Name FROM Seq ORDER BY Id").Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).ToArray())
         Assert.Equal("1.0.1", Prop(f, "Version"))
@@ -386,19 +403,22 @@ Public Class ApplicationsTests
         Sel("APX")
         S.Form.Config.DownloadFiles = True
         Try
-            Using d As New Dialogs
-                d.ExpectMessage(DialogResult.Yes)
-                d.Expect(Of frmSaveUpdates)(Sub(x)
-                                                x.txtPath.Text = target
-                                                x.DialogResult = DialogResult.OK
-                                            End Sub)
-                S.Click("apps", "update")
-                Assert.Equal(0, d.Pending)
-            End Using
+            For Each run As Integer In {1, 2} ' the second save finds every file in the folder
+                Using d As New Dialogs
+                    d.ExpectMessage(DialogResult.Yes)
+                    d.Expect(Of frmSaveUpdates)(Sub(x)
+                                                    x.txtPath.Text = target
+                                                    x.DialogResult = DialogResult.OK
+                                                End Sub)
+                    S.Click("apps", "update")
+                    Assert.Equal(0, d.Pending)
+                End Using
+            Next
         Finally
             S.Form.Config.DownloadFiles = False
         End Try
         Assert.True(File.Exists(Path.Combine(target, "APX 1.0.install")), S.LogText)
+        Assert.Contains(BridaTia.My.Resources.Resource.LogDbScriptsDownload, S.LogText)
         Assert.Equal(5, Directory.GetFiles(Path.Combine(target, "Files"), "*.zip").Length)
     End Sub
 

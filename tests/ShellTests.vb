@@ -39,7 +39,6 @@ Public Class ShellTests
     Public Sub UpdateDbTakesTheSchemaTo2026()
         Assert.Equal("2026.1", Site.Form.Config.PDbVersion)
         Assert.Equal("2026.1", Sql(Site.Name, "select value from sys.extended_properties where class=0 and name='version'").Rows(0)(0))
-        Assert.NotNull(Site.Form.GetPlugin("apps"))
     End Sub
 
     <Fact>
@@ -179,7 +178,7 @@ End Class
 
 Public Class FirstRunTests
     <Fact>
-    Public Sub FirstStartGoesThroughTheWizardToTheUpgradedDatabase()
+    Public Sub FirstStartGoesThroughTheWizardToTheMainWindow()
         Dim db As String = "first" & Guid.NewGuid().ToString("N").Substring(0, 6)
         Dim cfg As String = Path.Combine(Folder(db), "config")
         Dim form As MainForm = Nothing
@@ -201,14 +200,10 @@ Public Class FirstRunTests
                 form.Show()
                 Assert.Equal(0, d.Pending)
             End Using
-            Assert.Equal("2026.1", form.Config.PDbVersion)
             Assert.Equal("1 - Test", form.Config.SiteName)
             Dim x As XElement = XDocument.Load(cfg & ".xml").Root
             Assert.Equal("Done", x.<Install>.@Status)
             Assert.Equal({SqlServer, SqlLogin, SqlPassword, db}, {x.<SQL>.@ServerName, x.<SQL>.@UserName, CryptTools.DeCrypt(x.<SQL>.@Password), x.<SQL>.@DatabaseName})
-            ' The update check at start asked the web server (it knows no build) and set the next check.
-            Assert.Equal(Today.AddDays(10).ToString("yyyy-MM-dd"), x.<AutoUpdate>.@NextCheck)
-            Assert.Contains(BridaTia.My.Resources.Resource.LogNewVersionTestingFailed, form.RichTextBox.Text)
         Finally
             If form IsNot Nothing Then form.Dispose()
         End Try

@@ -116,6 +116,8 @@ Public Class Engine
         Run(Cn, "CREATE TEMP VIEW sysdatabases AS SELECT name, database_id AS dbid, data_path AS filename FROM " & m & ".databases")
         Run(Cn, "CREATE TEMP VIEW ""sys.database_files"" AS SELECT 0 AS type, data_name AS name, data_path AS physical_name FROM " & m & ".databases WHERE name='" & d.Name.Replace("'", "''") & "' UNION ALL SELECT 1, log_name, log_path FROM " & m & ".databases WHERE name='" & d.Name.Replace("'", "''") & "'")
         Run(Cn, "CREATE TEMP VIEW ""sys.extended_properties"" AS SELECT class, 0 AS major_id, 0 AS minor_id, name, value FROM main.__props")
+        Dim pages = Function(f As String) (New FileInfo(f).Length + 8191) \ 8192
+        Run(Cn, "CREATE TEMP VIEW ""sys.master_files"" AS " & String.Join(" UNION ALL ", Catalog.Values.ToList().Select(Function(x) String.Format("SELECT {0} AS database_id, 0 AS type, {1} AS size UNION ALL SELECT {0}, 1, {2}", x.Id, pages(x.DataPath), pages(x.LogPath)))))
         Schemas.Clear()
         Using r = Cmd(Cn, "SELECT lower(name) FROM __schemas").ExecuteReader()
           While r.Read() : Schemas.Add(r.GetString(0)) : End While
@@ -615,6 +617,20 @@ Public Class Engine
         Dim d = DbOf(Str(p(0)))
         If String.Equals(Db, d.Name, StringComparison.OrdinalIgnoreCase) Then Throw New SqlError("Cannot detach the database '" & d.Name & "' because it is currently in use.", 3703)
         SaveDb(d, True) : Return 0
+      Case "sp_msforeachdb"
+        ' The command runs here once for each database, ? standing for its name; [?].sys.extended_properties is that database's.
+        For Each d In Catalog.Values.ToList()
+          Dim own = String.Equals(d.Name, Db, StringComparison.OrdinalIgnoreCase)
+          If Not own Then Run(Conn, "ATTACH DATABASE @p AS foreachdb", d.DataPath)
+          Run(Conn, "CREATE TEMP VIEW ""foreachdb.sys.extended_properties"" AS SELECT class, name, value FROM " & If(own, "main", "foreachdb") & ".__props")
+          Try
+            ExecBatch(Str(pos(0)).Replace("[?].sys.extended_properties", "[foreachdb.sys.extended_properties]").Replace("?", d.Name), New Dictionary(Of String, Object))
+          Finally
+            Run(Conn, "DROP VIEW ""foreachdb.sys.extended_properties""")
+            If Not own Then Run(Conn, "DETACH DATABASE foreachdb")
+          End Try
+        Next
+        Return 0
       Case "sp_depends" : Depends(Str(ArgsOf(pos, named, "@objname")(0))) : Return 0
       Case "tsqlt.run" : TestRun(Str(ArgsOf(pos, named, "@testname")(0))) : Return 0
       Case "tsqlt.newtestclass"

@@ -31,9 +31,12 @@ CREATE TABLE DatabaseFiles(
   PRIMARY KEY (DatabaseName, Suffix))
 GO
 CREATE PROCEDURE spGetDatabasesData @SiteID smallint AS
+EXEC sp_MSforeachdb 'UPDATE DatabaseFiles SET ForceInsertMode=ISNULL((SELECT CONVERT(bit, value) FROM [?].sys.extended_properties WHERE class=0 AND name=''ForceInsertMode''), 0) WHERE FileName=''?'''
 SELECT F.FileName Id, F.DatabaseName, F.FileName, F.Description, F.Version,
   ISNULL(D.compatibility_level, 0) CompatibilityLevel, ISNULL(D.collation_name, '') Collation,
-  0 DataSize, 0 LogSize, F.SiteID, F.IsReplicationTarget, F.IsReplicationSource,
+  ISNULL((SELECT SUM(M.size) FROM sys.master_files M WHERE M.database_id=D.database_id AND M.type=0), 0) * 8 / 1024 DataSize,
+  ISNULL((SELECT SUM(M.size) FROM sys.master_files M WHERE M.database_id=D.database_id AND M.type=1), 0) * 8 / 1024 LogSize,
+  F.SiteID, F.IsReplicationTarget, F.IsReplicationSource,
   CASE WHEN D.name IS NULL THEN 0 ELSE 1 END [Exists], F.ForceInsertMode
 FROM DatabaseFiles F LEFT OUTER JOIN sys.databases D ON D.name=F.FileName
 WHERE F.SiteID=@SiteID
