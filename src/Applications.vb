@@ -1403,7 +1403,7 @@ Public Class Applications
 
             With LoadData
                 Path = ""
-                pCurrentDB = DatabaseName
+                pCurrentDB = FileName
                 .XmlDoc = Parent.OpenXmlDoc(Path, MainForm.DocTypes.DataFiles, DatabaseName, "", "")
                 If .XmlDoc Is Nothing Then
                     'Chyba - neni batches.xml, takze neni nic k importu

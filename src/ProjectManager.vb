@@ -1408,21 +1408,20 @@ Public Class ProjectManager
     ''' Recursively collects local files that have no node in N with the same FileName and
     ''' relative FilePath. Example: root "...\ABC 1.0\Files" and a file in "...\ABC
     ''' 1.0\Files\Lang" give FilePath "Lang"; a file directly in the root gives "". The XPath
-    ''' comparison is case-sensitive, so a case difference counts as redundant. They are added to
-    ''' Redundant (SynchronizeFiles hands it pRedundantFiles, Updater its own list).
+    ''' comparison is case-sensitive, so a case difference counts as redundant.
     ''' </summary>
-    Public Shared Sub FindRedundantFiles(RootPath As String, Folder As IO.DirectoryInfo, N As XmlNode, Redundant As List(Of IO.FileInfo))
+    Public Sub FindRedundantFiles(RootPath As String, Folder As IO.DirectoryInfo, N As XmlNode)
         If Not Directory.Exists(RootPath) Then Return
 
         For Each aFolder As DirectoryInfo In Folder.GetDirectories
-            FindRedundantFiles(RootPath, aFolder, N, Redundant)
+            FindRedundantFiles(RootPath, aFolder, N)
         Next
 
         Dim Filter As String = ""
         For Each aFile As IO.FileInfo In Folder.GetFiles
             Filter = String.Format("*[@FileName='{0}' and @FilePath='{1}']", aFile.Name, Mid(aFile.DirectoryName, RootPath.Length + 2).Replace(Path.DirectorySeparatorChar, "\"c))
             If N.SelectNodes(Filter).Count = 0 Then
-                Redundant.Add(aFile)
+                pRedundantFiles.Add(aFile)
             End If
         Next
     End Sub
@@ -1509,7 +1508,7 @@ Public Class ProjectManager
 
                 ' Relative paths are computed against the Templates root even when only one
                 ' subfolder is scanned.
-                FindRedundantFiles(aLocalPath & "\" & pCurrentApp & " " & pCurrentVer & "\Templates", New DirectoryInfo(aLocalPath & "\" & pCurrentApp & " " & pCurrentVer & IIf(MidPath = "", "\Templates", MidPath)), pFiles.SelectSingleNode("/Templates"), pRedundantFiles)
+                FindRedundantFiles(aLocalPath & "\" & pCurrentApp & " " & pCurrentVer & "\Templates", New DirectoryInfo(aLocalPath & "\" & pCurrentApp & " " & pCurrentVer & IIf(MidPath = "", "\Templates", MidPath)), pFiles.SelectSingleNode("/Templates"))
             End If
 
             'Synchronize Scripts
@@ -1560,7 +1559,7 @@ Public Class ProjectManager
                     If Directory.Exists(aLocalPath & "\" & pCurrentApp & " " & pCurrentVer & "\Scripts\" & ADb) Then
                         ' The root is "...\Scripts", not the database folder, because script
                         ' FilePath values begin with the database name.
-                        FindRedundantFiles(aLocalPath & "\" & pCurrentApp & " " & pCurrentVer & "\Scripts", New DirectoryInfo(aLocalPath & "\" & pCurrentApp & " " & pCurrentVer & "\Scripts\" & ADb & "\"), pFiles.SelectSingleNode("/Scripts"), pRedundantFiles)
+                        FindRedundantFiles(aLocalPath & "\" & pCurrentApp & " " & pCurrentVer & "\Scripts", New DirectoryInfo(aLocalPath & "\" & pCurrentApp & " " & pCurrentVer & "\Scripts\" & ADb & "\"), pFiles.SelectSingleNode("/Scripts"))
                     End If
                 Next
                 H = Nothing
@@ -1593,7 +1592,7 @@ Public Class ProjectManager
                 H = Nothing
 
                 If Directory.Exists(aLocalPath & "\" & pCurrentApp & " " & pCurrentVer & IIf(MidPath = "", "\Files", MidPath)) Then
-                    FindRedundantFiles(aLocalPath & "\" & pCurrentApp & " " & pCurrentVer & "\Files", New DirectoryInfo(aLocalPath & "\" & pCurrentApp & " " & pCurrentVer & IIf(MidPath = "", "\Files", MidPath)), pFiles.SelectSingleNode("/Files"), pRedundantFiles)
+                    FindRedundantFiles(aLocalPath & "\" & pCurrentApp & " " & pCurrentVer & "\Files", New DirectoryInfo(aLocalPath & "\" & pCurrentApp & " " & pCurrentVer & IIf(MidPath = "", "\Files", MidPath)), pFiles.SelectSingleNode("/Files"))
                 End If
 
                 Parent.Log.WriteLine("OK", ILogWriter.LineStyle.Title, LogIndex)

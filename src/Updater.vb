@@ -3,8 +3,8 @@ Imports System.IO
 Imports System.Data.SqlClient
 
 ''' <summary>
-''' Installs an application update from the /Build document of update.aspx: templates (then, as
-''' ProjectManager's synchronize, the unlisted ones deleted and the listed ones registered), files,
+''' Installs an application update from the /Build document of update.aspx: templates (then the
+''' application's own unlisted ones deleted and the listed ones registered), files,
 ''' database scripts (then the database version) and languages, each downloaded from SourcePath.
 ''' </summary>
 Public Class Updater
@@ -85,30 +85,37 @@ Public Class Updater
     End Function
 
     ''' <summary>
-    ''' As ProjectManager's synchronize does: deletes the files below TemplatePath that the update
-    ''' no longer lists, then replaces the application's Templates rows with the listed templates.
-    ''' Returns how many files were deleted.
+    ''' Deletes the files of the application's own Templates rows that the update no longer lists
+    ''' (other applications may share the templates folder: their files stay), then replaces those
+    ''' rows with the listed templates. Returns how many files were deleted.
     ''' </summary>
     Private Function SyncTemplates() As Integer
         Dim Count As Integer = 0
         If Not Directory.Exists(TemplatePath) Then Return 0
-        Dim Redundant As New List(Of FileInfo)
-        ProjectManager.FindRedundantFiles(TemplatePath, New DirectoryInfo(TemplatePath), XmlDoc.SelectSingleNode("/Build/Templates"), Redundant)
-        For Each F As FileInfo In Redundant
-            Dim Msg As String = My.Resources.Resource.LogTemplateDeleting & " " & F.FullName
-            Try
-                F.Delete()
-                Progress(Msg & vbTab & My.Resources.Resource.LodDeleted, ILogWriter.LineStyle.Proggress)
-                Count += 1
-            Catch ex As Exception
-                Failure(Msg & vbTab & My.Resources.Resource.LogUnableDeleted & " " & ex.Message)
-            End Try
+        Dim Listed As New List(Of String)
+        For Each Node As XmlNode In XmlDoc.SelectNodes("/Build/Templates/Template")
+            Listed.Add(LCase(Path.Combine(Path.Combine(TemplatePath, Node.Attributes("FilePath").Value), Node.Attributes("FileName").Value)))
         Next
         With pConfig.SqlCommand
             Try
                 .Connection.Open()
-                .CommandText = "DELETE Templates WHERE ApplicationCode=@App"
+                .CommandText = "SELECT Folder,FileName FROM Templates WHERE ApplicationCode=@App"
                 .Parameters.AddWithValue("@App", AppCode)
+                Dim Own As New DataTable
+                Own.Load(.ExecuteReader())
+                For Each Row As DataRow In Own.Rows
+                    Dim F As String = Path.Combine(Row("Folder"), Row("FileName"))
+                    If Listed.Contains(LCase(F)) OrElse Not File.Exists(F) Then Continue For
+                    Dim Msg As String = My.Resources.Resource.LogTemplateDeleting & " " & F
+                    Try
+                        File.Delete(F)
+                        Progress(Msg & vbTab & My.Resources.Resource.LodDeleted, ILogWriter.LineStyle.Proggress)
+                        Count += 1
+                    Catch ex As Exception
+                        Failure(Msg & vbTab & My.Resources.Resource.LogUnableDeleted & " " & ex.Message)
+                    End Try
+                Next
+                .CommandText = "DELETE Templates WHERE ApplicationCode=@App"
                 .ExecuteNonQuery()
                 .CommandText = "INSERT INTO Templates(ApplicationCode,Folder,TemplateCode,Language,Version,FileName,FileNameUID) VALUES (@App,@Folder,@Code,'CZ',@Version,@FileName,@UID)"
                 For Each Node As XmlNode In XmlDoc.SelectNodes("/Build/Templates/Template")

@@ -346,9 +346,13 @@ Public Class ApplicationsTests
     <Fact>
     Public Sub UpdateInstallsTemplatesFilesScriptsLanguagesThenTheCustomScript()
         Dim f As String = AddFile("APX", "APXUPD", "update")
+        ' APX's own template that the update no longer lists, and APZ's in the same folder
         Dim old As String = Path.Combine(S.Item("Paths", "Templates"), "sub", "old.txt")
+        Dim other As String = Path.Combine(S.Item("Paths", "Templates"), "sub", "z.txt")
         Directory.CreateDirectory(Path.GetDirectoryName(old))
         File.WriteAllText(old, "no longer listed")
+        File.WriteAllText(other, "APZ")
+        Sql(S.Name, "INSERT INTO Templates(ApplicationCode,Folder,TemplateCode,Language,Version,FileName,FileNameUID) VALUES ('APX',@p0,'old','CZ','0.9','old.txt','u1'),('APZ',@p0,'z','CZ','1.0','z.txt','u2')", Path.GetDirectoryName(old))
         Sel("APX")
         Using d As New Dialogs
             d.ExpectMessage(DialogResult.Yes).ExpectMessage(DialogResult.Yes)
@@ -358,7 +362,8 @@ Public Class ApplicationsTests
         Assert.True(File.Exists(Path.Combine(S.Item("Paths", "Templates"), "sub", "t1.txt")), S.LogText)
         Assert.False(File.Exists(old))
         Assert.Contains(BridaTia.My.Resources.Resource.LogDeletedCount & vbTab & "1", S.LogText)
-        Assert.Equal("t1.txt", Sql(S.Name, "SELECT FileName FROM Templates WHERE ApplicationCode='APX'").Rows(0)(0))
+        Assert.Equal({"APX t1.txt", "APZ z.txt"}, Sql(S.Name, "SELECT ApplicationCode,FileName FROM Templates ORDER BY ApplicationCode").Rows.Cast(Of DataRow).Select(Function(r) r(0) & " " & r(1)))
+        Assert.True(File.Exists(other))
         Assert.Equal("file", File.ReadAllText(Path.Combine(S.Item("Paths", "Application"), "app.txt")))
         Assert.Equal({"second", "third"}, Sql(f, "SELECT Name FROM Seq ORDER BY Id").Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).ToArray())
         Assert.Equal("1.0.1", Prop(f, "Version"))

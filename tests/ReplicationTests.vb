@@ -251,8 +251,13 @@ Public Class ReplicationTests
         End Using
         Assert.True(File.Exists(Path.Combine(Site.Item("Paths", "Offline"), "Data", "Site_0006", R.Db & "_0006_0002.zip")))
         Assert.Equal(0, Sql(R.DbFile, "SELECT * FROM Animals WHERE SiteID=6").Rows.Count)
+        ' the list, not reloaded, still saves its ticks into the database file
+        Dim item As ListViewItem = Site.Form.ListView.Items.Cast(Of ListViewItem).Single(Function(i) i.SubItems(1).Text = "006")
+        item.Checked = False
+        TestSite.Pump(50)
+        Assert.Equal(0L, CLng(Sql(R.DbFile, "SELECT Active FROM rep.DataSources WHERE SiteID=6").Rows(0)(0)))
         Dim target As String = Path.Combine(Folder(Site.Name), "joined.txt")
-        Site.Form.ListView.Items.Cast(Of ListViewItem).Single(Function(i) i.SubItems(1).Text = "006").Selected = True
+        item.Selected = True
         Using New Dialogs().ExpectFile(target)
             Site.Click("apps", "joinbatch")
         End Using
