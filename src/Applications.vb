@@ -101,6 +101,7 @@ Public Class Applications
 
         Catch ex As Exception
             Parent.Log.WriteLine(ex.Message, ILogWriter.LineStyle.Err, -1, False, False)
+            Exit Sub
         End Try
 
         For Each row In DalroriaApplications.Rows
@@ -910,7 +911,7 @@ Public Class Applications
                                     .Parameters.AddWithValue("@SiteID", strs(0))
                                     .ExecuteNonQuery()
                                 Catch ex As Exception
-
+                                    Parent.Log.WriteLine(ex.Message, ILogWriter.LineStyle.Err, -1, False, False)
                                 Finally
                                     .Connection.Close()
                                 End Try
@@ -1565,6 +1566,7 @@ Public Class Applications
             Dim da As New SqlDataAdapter(cmd)
             da.Fill(pDS)
             pDS.PrimaryKey = New DataColumn() {pDS.Columns("SiteID")}
+            .Connection.Close()
 
         End With
     End Sub
@@ -1945,6 +1947,8 @@ Public Class Applications
                 Parent.Log.WriteLine("shrink" & vbTab & "OK (" & Format(d, "0.0") & " s)", ILogWriter.LineStyle.Proggress, -2, True, False)
             Catch ex As Exception
                 Parent.Log.WriteLine(ex.Message, ILogWriter.LineStyle.Err, -1, False, False)
+            Finally
+                .Connection.Close()
             End Try
         End With
 
@@ -1965,6 +1969,8 @@ Public Class Applications
                 Parent.Log.WriteLine("reindexace" & vbTab & "OK (" & Format(d, "0.0") & " s)", ILogWriter.LineStyle.Proggress, -2, True, False)
             Catch ex As Exception
                 Parent.Log.WriteLine(ex.Message, ILogWriter.LineStyle.Err, -1, False, False)
+            Finally
+                .Connection.Close()
             End Try
         End With
         Parent.Log.WriteLine("hotovo", ILogWriter.LineStyle.Title, -1, False, False)
@@ -2261,6 +2267,11 @@ Public Class Applications
                 Parent.Log.WriteLine(My.Resources.Resource.LogCompleted & vbTab & Format(d, "0.0 s"), ILogWriter.LineStyle.Proggress, -2, True, False)
             Catch ex As Exception
                 Parent.Log.WriteLine(ex.Message, ILogWriter.LineStyle.Err, -1, False, False)
+                ' A failed restore must not leave the database in single-user mode.
+                If .CommandText = NewSql2 Then
+                    .CommandText = NewSql3
+                    .ExecuteNonQuery()
+                End If
             Finally
                 con = Nothing
                 .Connection.Close()

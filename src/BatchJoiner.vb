@@ -177,6 +177,7 @@ Public Class BatchJoiner
             writer.Write(str)
         Next
         writer.Flush()
+        writer.Close()
 
         Dim dlg As New SaveFileDialog
 
@@ -186,6 +187,7 @@ Public Class BatchJoiner
         Else
             Progress("přerušeno", ILogWriter.LineStyle.Err)
         End If
+        File.Delete(fileName)
 
         dlg = Nothing
     End Sub

@@ -55,7 +55,7 @@ Public Class LogWriter
       With pRT
 
          If FixedSizeFont Then
-            .Font = New Font("Consolas", 9)
+            If .Font.FontFamily.Name <> "Consolas" Then .Font = New Font("Consolas", 9)
          Else
             If .Font.FontFamily.Name <> "Microsoft Sans Serif" Then
                .Font = New Font("Microsoft Sans Serif", 8.25)
@@ -223,12 +223,16 @@ Friend Module Tools
       Stream = New ZipInputStream(IO.File.OpenRead(ZipName))
       Stream.GetNextEntry()
 
-      Dim Content As Object = ReadFromBuffer(Stream, CodePage)
-      Stream.Close()
+      Dim Content As Object
+      Try
+         Content = ReadFromBuffer(Stream, CodePage)
+      Finally
+         Stream.Close()
+      End Try
 
       IO.File.Delete(ZipName)
 
-      If Asc(Content.Chars(0)) = 63 Then
+      If Content.Length > 0 AndAlso Asc(Content.Chars(0)) = 63 Then
          Return Content.Substring(1)
       Else
          Return Content

@@ -190,6 +190,7 @@ Public Class Computers
                 .ExecuteNonQuery()
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.Critical, My.Resources.Resource.AddComputer)
+                Return False
             Finally
                 .Connection.Close()
             End Try
@@ -254,7 +255,7 @@ Public Class Computers
                 .Transaction.Commit()
 
             Catch ex As Exception
-                .Transaction.Rollback()
+                If .Transaction IsNot Nothing Then .Transaction.Rollback()
                 MsgBox(ex.Message, MsgBoxStyle.Critical, "Computers.Delete")
             Finally
                 .Connection.Close()

@@ -177,6 +177,7 @@ Private Sub LoadFrameworks()     'Lang.NET naistalovane frameworky
 			installedFrameworks &= s & "; "
 			If s.StartsWith("9.") Then pIsNET9Installed = True
 		Next
+		keys.Close()
 		' Removes the last separator: {"8.0.1", "9.0.0"} becomes "8.0.1; 9.0.0".
 		pInstalledFrameworks = installedFrameworks.TrimEnd(" "c).TrimEnd(";"c)
 	Catch ex As Exception
@@ -185,10 +186,11 @@ Private Sub LoadFrameworks()     'Lang.NET naistalovane frameworky
 End Sub
 
  ''' <summary>
- ''' With silent set, or with exactly one site, the first entry is returned without a dialog. The
- ''' list must hold at least one entry, because Item(0) throws on an empty list.
+ ''' With silent set, or with exactly one site, the first entry is returned without a dialog. An
+ ''' empty list (no active site, or a SiteId that matches no row) gives an empty site, id 0.
  ''' </summary>
  Private Function SelectSite(ByVal sites As List(Of SiteInfo), ByVal silent As Boolean) As SiteInfo
+   If sites.Count = 0 Then Return New SiteInfo
    If silent OrElse sites.Count = 1 Then
      Return sites.Item(0)
    End If
@@ -223,9 +225,8 @@ End Sub
 #Region "DB config"
 
  ''' <summary>
- ''' Built on first use and then cached. Nothing in this class clears the cache, so later edits to
- ''' server, login or database do not reach this string. An empty SQL user means Windows
- ''' authentication.
+ ''' Built on first use and then cached. A change of server or login in the settings clears the
+ ''' cache. An empty SQL user means Windows authentication.
  ''' </summary>
  <Browsable(False)> Public ReadOnly Property SqlConectionString() As String
    Get
@@ -335,6 +336,7 @@ End Sub
          Doc.Item("SQL", "ServerName") = form.txtSQLServer.Text
          SqlUser = form.txtSQLLogin.Text
          SqlPassword = form.txtSQLPassword.Text
+         _pSqlConString = ""
          ' New Version throws if the dialog text is not a version string such as "15.0.2000".
          _pVersion = New Version(form.txtSQLVersion.Text)
          _pDbName = ""
@@ -467,21 +469,21 @@ End Sub
          cmd.Connection.ChangeDatabase("master")
          cmd.ExecuteNonQuery()
        Catch ex As Exception
+         Throw
        Finally
          cmd.Connection.Close()
        End Try
        cmd = Nothing
      End If
-     ' The stored value changes even when the ALTER fails.
+     ' A failed ALTER is thrown above, so the stored value changes only when it succeeds.
      _pDefaultCompatibilityLevel = value
    End Set
  End Property
 
  <Browsable(False)> Public ReadOnly Property DefaultCompatibilityLevelYear() As Integer
    Get
-     ' This relies on member names of the form SQL_yyyy: "SQL_2019".Substring(4) gives 2019. An
-     ' unnamed level makes ToString return digits only, and for 0 ("0") Substring throws.
-     Return CInt(Me.DefaultCompatibilityLevel.ToString().Substring(4))
+     ' 150 gives 2019. A level not loaded (0) or with no named member, such as 90, gives 0.
+     Return Tools.GetSqlVersion(Me.DefaultCompatibilityLevel)
    End Get
  End Property
 
@@ -520,6 +522,9 @@ End Sub
 
      ' Both "15" and "16" map to Dalroria16. A missing or unknown value gives Dalroria25.
      Select Case version
+       Case "07"
+         Return DalroriaVersions.Dalroria07
+
        Case "15"
          Return DalroriaVersions.Dalroria16
 
@@ -560,7 +565,7 @@ End Sub
 Public ReadOnly Property ForcePigmatic22() As Boolean
 	Get
 		' Major 14 is SQL Server 2017.
-		Return SqlVersion.Major >= 14 AndAlso (DalroriaVersion = DalroriaVersions.Dalroria22 Or DalroriaVersion = DalroriaVersions.Dalroria25)
+		Return SqlVersion IsNot Nothing AndAlso SqlVersion.Major >= 14 AndAlso (DalroriaVersion = DalroriaVersions.Dalroria22 Or DalroriaVersion = DalroriaVersions.Dalroria25)
 	End Get
 End Property
 
@@ -880,7 +885,7 @@ End Property
 
  <LocalizedCategory(7), LocalizedDisplayName(7, 4), LocalizedDescription(7, 4)> Public Property ContactConsent() As Boolean
    Get
-     Return CDbl(Doc.Item("Contact", "Consent")) = 1
+     Return Val(Doc.Item("Contact", "Consent")) = 1
    End Get
    Set(ByVal Value As Boolean)
      Doc.Item("Contact", "Consent") = IIf(Value, "1", "0")

@@ -80,6 +80,8 @@ Public Class DataBatchesManager
                 MsgBox(My.Resources.Resource.MsgNoneNewDataSources, MsgBoxStyle.Information)
             End If
             AddDataSourceForm = Nothing
+        Catch ex As OperationCanceledException
+            Throw
         Catch ex As Exception
             pLog.WriteLine(ex.Message, ILogWriter.LineStyle.Err)
         End Try
@@ -235,7 +237,7 @@ Public Class DataBatchesManager
                                 Cmd2.Transaction.Commit()
                                 pLog.WriteLine(My.Resources.Resource.BatchContinuityErrorSolved, ILogWriter.LineStyle.Description)
                             Catch ex As Exception
-                                Cmd2.Transaction.Rollback()
+                                If Cmd2.Transaction IsNot Nothing Then Cmd2.Transaction.Rollback()
                                 pLog.WriteLine(ex.Message, ILogWriter.LineStyle.Err)
                                 pLog.WriteLine(My.Resources.Resource.BatchContinuityProblemUnSolved, ILogWriter.LineStyle.Description)
                             Finally
@@ -322,7 +324,8 @@ Public Class DataBatchesManager
                     pLog.WriteLine(My.Resources.Resource.LogBatchGeneratingDataRows & vbTab & rCount & "/" & RowCount, ILogWriter.LineStyle.Proggress, -2, True)
                     FileZipCreated = True
                 Catch ex As Exception
-                    'It's a different kind of error. Must be dealt with in a special way
+                    pLog.WriteLine(ex.Message, ILogWriter.LineStyle.Err)
+                    Throw New Exception(My.Resources.Resource.LogFailed)
                 Finally
                     Cmd.Connection.Close()
                 End Try
@@ -345,11 +348,14 @@ Public Class DataBatchesManager
             Try
                 Cmd.Connection.Open()
                 Cmd.Connection.ChangeDatabase(DatabaseFileName)
+                Cmd.Transaction = Cmd.Connection.BeginTransaction()
                 Cmd.CommandText = String.Format("UPDATE Changes SET BatchNumber={0} WHERE BatchNumber IS NULL and RowId<={1}", CurrentBatchNumber, LastRow)
                 Cmd.ExecuteNonQuery()
                 Cmd.CommandText = String.Format("INSERT INTO rep.DataBatches(BatchNumber,LastRowNumber,[Size],CompressedSize,LastEventDate) VALUES ({0},{1},{2},{3},'{4}')", CurrentBatchNumber, LastRow, Size, CompressedSize, Left(dFileDate.Replace("-", ""), 8))
                 Cmd.ExecuteNonQuery()
+                Cmd.Transaction.Commit()
             Catch ex As Exception
+                If Cmd.Transaction IsNot Nothing Then Cmd.Transaction.Rollback()
                 pLog.WriteLine(ex.Message, ILogWriter.LineStyle.Err)
             Finally
                 Cmd.Connection.Close()

@@ -24,6 +24,7 @@ Public Class FileLogWriter
 
   Public Sub Clear() Implements ILogWriter.Clear
     File.AppendAllText(pFile, vbCrLf & "---------------------------------------------------------------------------------------------------")
+    oldLeft = Nothing
   End Sub
 
   Private oldLeft As String

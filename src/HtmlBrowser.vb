@@ -30,7 +30,7 @@ Public Class HtmlBrowser
             If tsbCanceled.Checked Then lFilter += "1" Else lFilter += "0"
             If tsbFinished.Checked Then lFilter += "1" Else lFilter += "0"
             If tsbauto.Checked Then lFilter += "&autoexpand=1"
-            If Not tstxtBy.Text = "" Then lFilter += "&by=" + tstxtBy.Text
+            If Not tstxtBy.Text = "" Then lFilter += "&by=" + Uri.EscapeDataString(tstxtBy.Text)
             Return lFilter
         End Get
     End Property

@@ -82,10 +82,10 @@ Public Class LngTools
     End Function
 
     Private Shared Sub CreateFile(ByVal fileName As String, ByVal Buffer() As Byte, Optional ByVal assembyDate As Date? = Nothing)
-        With File.Create(fileName)
-            .Write(Buffer, 0, Buffer.GetLength(0))
-            .Close()
-        End With
+        Using fs As FileStream = File.Create(fileName)
+            fs.Write(Buffer, 0, Buffer.GetLength(0))
+            fs.Close()
+        End Using
         ' Stamping the program's date makes the next IsOlder check false until the program file is
         ' newer.
         If (assembyDate IsNot Nothing) Then File.SetLastWriteTime(fileName, assembyDate.Value)

@@ -151,7 +151,7 @@ Public Class MainForm
       TreeView.SelectedNode = TreeView.Nodes(0)
       UpdateApp()
       Me.Focus()
-      If Me.Config.DalroriaVersion = BridaTia.Config.DalroriaVersions.Dalroria22 AndAlso Me.Config.SqlVersion.Major < 14 Then
+      If Me.Config.DalroriaVersion = BridaTia.Config.DalroriaVersions.Dalroria22 AndAlso Me.Config.SqlVersion IsNot Nothing AndAlso Me.Config.SqlVersion.Major < 14 Then
         Log.WriteLine("CHYBA KONFIGURACE: Pro Dalroria 22 je vyžadován SQL Server 2017 a novější", ILogWriter.LineStyle.Err)
       End If
       If Me.Config.ApplicationPath.ToLower().Contains("%appcode%") OrElse Me.Config.TemplatePath.ToLower().Contains("%appcode%") Then
@@ -160,7 +160,7 @@ Public Class MainForm
         End If
       End If
       If Me.Config.DalroriaVersion = BridaTia.Config.DalroriaVersions.Dalroria25 Then
-        If Me.Config.SqlVersion.Major < 14 Then
+        If Me.Config.SqlVersion IsNot Nothing AndAlso Me.Config.SqlVersion.Major < 14 Then
           Log.WriteLine("CHYBA KONFIGURACE: Pro Dalroria 25 je vyžadován SQL Server 2017 a novější", ILogWriter.LineStyle.Err)
         End If
         If Not Me.Config.IsNET9Installed Then
@@ -442,6 +442,7 @@ Public Class MainForm
             b.AppendLine(buf)
           End If
         Loop
+        sr.Close()
       Next
       b.AppendLine("</DataFiles>")
       ret.LoadXml(b.ToString)
@@ -713,7 +714,7 @@ Public Class MainForm
         .Transaction.Commit()
       Catch ex As Exception
         Log.WriteLine(ex.Message, ILogWriter.LineStyle.Err)
-        .Transaction.Rollback()
+        If .Transaction IsNot Nothing Then .Transaction.Rollback()
         Throw New Exception()
       Finally
         .Connection.Close()

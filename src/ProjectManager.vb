@@ -915,6 +915,7 @@ Public Class ProjectManager
                     Return True
 
                 Case ActionTypes.ListViewSelectionChanged
+                    If Parent.ListView.SelectedItems.Count = 0 Then Return True
                     ' The CheckOwner Tag is the CheckID. "" means unchecked, so Remove and
                     ' Check are allowed. "-1" means linked, so Commit and UnCheck stay off.
                     Dim CheckOwner As String = Parent.ListView.SelectedItems(0).SubItems.Item("CheckOwner").Tag
@@ -1006,13 +1007,12 @@ Public Class ProjectManager
         Else
             Dim msg As String = Ex.Message
             ' Shows only the text between "<<<<" and ">>>>" when present. For example
-            ' "x<<<<File locked>>>>y" gives "File locked". A marker at position 0 is not
-            ' treated as a marker.
+            ' "x<<<<File locked>>>>y" and "<<<<File locked>>>>" give "File locked".
             Dim bpos As Int32 = msg.IndexOf("<<<<")
-            If bpos > 0 Then
+            If bpos >= 0 Then
                 msg = msg.Substring(bpos + 4)
                 bpos = msg.IndexOf(">>>>")
-                If bpos > 0 Then
+                If bpos >= 0 Then
                     msg = Left(msg, bpos)
                 End If
             End If
@@ -1195,6 +1195,7 @@ Public Class ProjectManager
                 aNode.Nodes.Add("Builds", "Builds", "doc_sql", "doc_sql")
                 aNode.Nodes.Add("Tests", "Tests", "doc_sql", "doc_sql")
 
+                LastPath = ""
                 For Each Script As XmlNode In pFiles.SelectNodes("/Scripts/Script[@DatabaseName='" & Db & "']")
                     Path = Script.Attributes("FilePath").Value
                     If Path <> LastPath Then
@@ -1210,6 +1211,7 @@ Public Class ProjectManager
             'Add files
             aNode = pCurrentProject.Nodes.Add("Files", "Files", "doc_dll", "doc_dll")
             aNode.Tag = "Files"
+            LastPath = ""
 
             For Each AFile As XmlNode In pFiles.SelectNodes("/Files/File")
                 Path = AFile.Attributes("FilePath").Value
@@ -1419,7 +1421,7 @@ Public Class ProjectManager
 
         Dim Filter As String = ""
         For Each aFile As IO.FileInfo In Folder.GetFiles
-            Filter = String.Format("*[@FileName='{0}' and @FilePath='{1}']", aFile.Name, Mid(aFile.DirectoryName, RootPath.Length + 2).Replace(Path.DirectorySeparatorChar, "\"c))
+            Filter = String.Format("*[@FileName=""{0}"" and @FilePath=""{1}""]", aFile.Name, Mid(aFile.DirectoryName, RootPath.Length + 2).Replace(Path.DirectorySeparatorChar, "\"c))
             If N.SelectNodes(Filter).Count = 0 Then
                 pRedundantFiles.Add(aFile)
             End If
@@ -2034,6 +2036,7 @@ Public Class ProjectManager
                 ProjectService.RemoveFiles(aList.ToArray(GetType(String)))
             Catch Ex As Exception
                 HandleWseException(Ex)
+                Return False
             End Try
             Parent.Log.WriteLine("OK", ILogWriter.LineStyle.Message, LogIndex)
             For Each D As String In aList
@@ -2393,7 +2396,7 @@ Public Class ProjectManager
         Next
 
         For Each DS As DirectoryInfo In Dir.GetDirectories
-            ScriptFolder(SW, DS.FullName, Root)
+            FlPos += ScriptFolder(SW, DS.FullName, Root)
         Next
 
         Return FlPos

@@ -557,6 +557,7 @@ Public Class Replicator
                 rdr = Nothing
             Catch ex As Exception
                 Progress(ex.Message, ILogWriter.LineStyle.Err)
+                Throw
             Finally
                 .Connection.Close()
             End Try

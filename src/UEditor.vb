@@ -6,10 +6,11 @@ Public Class FolderEditor : Inherits UITypeEditor
     ''' returned, so the value may come back unchanged.
     ''' </summary>
     Public Overloads Overrides Function EditValue(ByVal context As System.ComponentModel.ITypeDescriptorContext, ByVal provider As System.IServiceProvider, ByVal value As Object) As Object
-        Dim DLG As New FolderBrowserDialog
-        DLG.SelectedPath = CType(value, String)
-        DLG.ShowDialog()
-        Return DLG.SelectedPath
+        Using DLG As New FolderBrowserDialog
+            DLG.SelectedPath = CType(value, String)
+            DLG.ShowDialog()
+            Return DLG.SelectedPath
+        End Using
     End Function
     Public Overrides Function GetEditStyle(ByVal context As System.ComponentModel.ITypeDescriptorContext) As System.Drawing.Design.UITypeEditorEditStyle
         Return UITypeEditorEditStyle.Modal
@@ -25,13 +26,14 @@ Public Class FileEditor : Inherits UITypeEditor
         ' and reading FileType throws. Only the first type is used. For example, "xml" gives the
         ' filter "*.xml|*.xml".
         Dim Ft As String = CType(System.Attribute.GetCustomAttribute(context.Instance.GetType, GetType(FileTypeAttribute)), FileTypeAttribute).FileType(0)
-        Dim DLG As New OpenFileDialog
-        DLG.FileName = CType(value, String)
-        DLG.Filter = "*." & Ft & "|*." & Ft
-        DLG.FilterIndex = 0
-        ' As in FolderEditor, the result is ignored and FileName is returned as it stands.
-        DLG.ShowDialog()
-        Return DLG.FileName
+        Using DLG As New OpenFileDialog
+            DLG.FileName = CType(value, String)
+            DLG.Filter = "*." & Ft & "|*." & Ft
+            DLG.FilterIndex = 0
+            ' As in FolderEditor, the result is ignored and FileName is returned as it stands.
+            DLG.ShowDialog()
+            Return DLG.FileName
+        End Using
     End Function
     Public Overrides Function GetEditStyle(ByVal context As System.ComponentModel.ITypeDescriptorContext) As System.Drawing.Design.UITypeEditorEditStyle
         Return UITypeEditorEditStyle.Modal

@@ -41,7 +41,7 @@ Public Class Uploader : Inherits BackgroundProcess
                 UI.SourceFileType = LCase(IO.Path.GetExtension(FN))
                 UI.FileName = IO.Path.GetFileNameWithoutExtension(FN)
                 UI.FileNameUID = Guid.NewGuid
-                If UI.FileSize >= MAX_FILE_SIZE Then
+                If FileLen(FN) >= MAX_FILE_SIZE Then
                     Throw New Exception("Max size of file to upload is" & CStr(MAX_FILE_SIZE))
                 End If
                 pUploadInfos.Add(UI)
@@ -79,12 +79,12 @@ Public Class Uploader : Inherits BackgroundProcess
         Catch X As Exception
             Dim XMsg As String = X.Message
             ' When the message carries text between "<<<<" and ">>>>", only that text is rethrown.
-            ' For example, "x<<<<Disk full>>>>y" gives "Disk full".
+            ' For example, "x<<<<Disk full>>>>y" and "<<<<Disk full>>>>" give "Disk full".
             Dim XIdx As Integer = XMsg.IndexOf("<<<<")
-            If XIdx > 0 Then
+            If XIdx >= 0 Then
                 XMsg = XMsg.Substring(XIdx + 4)
                 XIdx = XMsg.IndexOf(">>>>")
-                If XIdx > 0 Then XMsg = Left(XMsg, XIdx)
+                If XIdx >= 0 Then XMsg = Left(XMsg, XIdx)
             End If
             Throw New Exception(XMsg)
         End Try
@@ -154,7 +154,7 @@ Public Class Uploader : Inherits BackgroundProcess
                 Dim B(BlockSize - 1) As Byte
                 For I As Integer = 1 To BlockCount
                     ' A cancel between blocks returns before ConfirmUpload is called.
-                    If CancellationPending Then Exit Function
+                    If CancellationPending Then BR.Close() : Exit Function
                     BR.Read(B, 0, CInt(BlockSize))
                     pUploadService.UploadData(UI.FileUID, B)
                     XferPos += BlockSize
@@ -163,7 +163,7 @@ Public Class Uploader : Inherits BackgroundProcess
                 ' Sends the bytes left over after the whole blocks, in an array sized to fit them
                 ' exactly.
                 If XferPos < UploadSize Then
-                    If CancellationPending Then Exit Function
+                    If CancellationPending Then BR.Close() : Exit Function
                     Dim F As Long = UploadSize - XferPos
                     ReDim B(F - 1)
                     BR.Read(B, 0, CInt(F))
@@ -179,6 +179,7 @@ Public Class Uploader : Inherits BackgroundProcess
                     Progress("Upload souboru se nezdařil", ILogWriter.LineStyle.Err, -1)
                 End If
             End If
+            If SourceFile <> UI.SourceFile Then IO.File.Delete(SourceFile)
         Catch ex As Exception
             Throw ex
         End Try

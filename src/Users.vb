@@ -180,7 +180,7 @@ Public Class Users
                     .Transaction.Commit()
                     Return True
                 Catch vEx As Exception
-                    .Transaction.Rollback()
+                    If .Transaction IsNot Nothing Then .Transaction.Rollback()
                     MsgBox(vEx.ToString, MsgBoxStyle.Critical, "Users.RemoveUser")
                 Finally
                     .Connection.Close()

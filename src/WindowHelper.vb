@@ -12,8 +12,8 @@ Friend Module WindowHelper
         DWMWCP_ROUNDSMALL = 3 ' Round the corners if appropriate, with a small radius
     End Enum
     <DllImport("dwmapi.dll", EntryPoint:="DwmSetWindowAttribute", CharSet:=CharSet.Unicode, PreserveSig:=False)>
-    Public Function DwmSetWindowAttribute(ByVal hwnd As IntPtr, ByVal attribute As DWMWINDOWATTRIBUTE, ByRef pvAttribute As DWM_WINDOW_CORNER_PREFERENCE, ByVal cbAttribute As UInteger) As Object
-    End Function
+    Public Sub DwmSetWindowAttribute(ByVal hwnd As IntPtr, ByVal attribute As DWMWINDOWATTRIBUTE, ByRef pvAttribute As DWM_WINDOW_CORNER_PREFERENCE, ByVal cbAttribute As UInteger)
+    End Sub
     ' Here, hwnd is the Window Handle of your window, attribute is the Window Attribute to change and pvAttribute is the blittable object that determines how the corners are rounded
     '.cbAttribute value should be the size of the object you specify in pvAttribute.
     Public Sub SetCorners(ByVal form As Form)

@@ -52,6 +52,8 @@ Public Class frmSQLSetup
 
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Critical, "Ověření se nezdařilo")
+        Finally
+            If objComm.Connection IsNot Nothing Then objComm.Connection.Close()
         End Try
     End Sub
 

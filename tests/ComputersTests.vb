@@ -75,5 +75,11 @@ Public Class ComputersTests
             Assert.Equal(left, CInt(S.Scalar("SELECT COUNT(*) FROM Instalations WHERE ComputerName='DEL'")))
         Next
         Assert.Null(Row("DEL"))
+        ' with the server out of reach the delete shows the error and changes nothing
+        AddComputerRow("DEL", "d")
+        S.Show("computers")
+        S.SelectItem("DEL")
+        S.PressOutOfReach("computers\delete")
+        Assert.Equal(1, CInt(S.Scalar("SELECT COUNT(*) FROM Computers WHERE ComputerName='DEL'")))
     End Sub
 End Class

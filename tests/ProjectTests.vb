@@ -237,6 +237,7 @@ Public Class ProjectTests
         Local("Files\Lang\cz.txt", "mine")
         File.SetLastWriteTime(Local("Files\Lang\cz.txt"), Now)
         Local("Scripts\Main\Views\old.sql", "x")
+        Local("Scripts\Main\Views\it's.sql", "x")
         S.Node("ABC1.0")
         Using d As New Dialogs
             d.ExpectMessage(DialogResult.Yes)
@@ -248,6 +249,7 @@ Public Class ProjectTests
         Assert.True(File.Exists(Local("Scripts\Main\Tests\Orders\Totals.sql")))
         Assert.Equal("mine", File.ReadAllText(Local("Files\Lang\cz.txt")))
         Assert.False(File.Exists(Local("Scripts\Main\Views\old.sql")))
+        Assert.False(File.Exists(Local("Scripts\Main\Views\it's.sql")))
         Assert.Contains("Updated  3 from 4 files", S.LogText)
         Dim t As DataTable = Sql(S.Name, "select TemplateCode, FileName, FileNameUID from Templates where ApplicationCode='ABC'")
         Assert.Equal({"Inv", "Inv.xlsx", NameUid("pt1")}, t.Rows.Cast(Of DataRow).Single().ItemArray.Select(Function(x) CStr(x)))
@@ -434,6 +436,16 @@ Public Class ProjectTests
         Uploaded()
         Dim e As XElement = Server().Element("Scripts").Elements().Last()
         Assert.Equal({"vwNew", "Views", "Main\Views", "1"}, {"ScriptName", "Folder", "FilePath", "Actual"}.Select(Function(a) CStr(e.Attribute(a))))
+        ' a file over the size limit is refused when it is chosen
+        src = Path.Combine(S.Item("Paths", "New"), "vwBig.sql")
+        Using f As FileStream = File.Create(src)
+            f.SetLength(25000000)
+        End Using
+        Using New Dialogs().ExpectFile(src)
+            S.Click("proj", "addfile")
+        End Using
+        Assert.Contains("Max size of file to upload", S.LogText)
+        Assert.DoesNotContain(Server().Element("Scripts").Elements(), Function(x) CStr(x.Attribute("ScriptName")) = "vwBig")
     End Sub
 
     <Fact>

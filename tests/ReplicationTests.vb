@@ -295,9 +295,11 @@ Public Class ReplicationTests
         Assert.Contains("RowsCount", Assert.Throws(Of Exception)(Sub() k.Add(dir, "", "c", "3")).Message)
         Assert.Contains("command", Assert.Throws(Of Exception)(Sub() k.Add(dir, "", "d", "3")).Message)
         Dim target As String = Path.Combine(dir, "joined.txt")
+        Dim temps() As String = Directory.GetFiles(Path.GetTempPath(), "*.tmp")
         Using New Dialogs().ExpectFile(target)
             j.Finish()
         End Using
+        Assert.Equal(temps, Directory.GetFiles(Path.GetTempPath(), "*.tmp"))
         Dim lines() As String = File.ReadAllLines(target)
         Assert.Equal({"BatchNumber: 1", "FirstRow: 1", "RowsCount: 3"}, lines.Skip(2).Take(3))
         Assert.Equal({"Animals: I1,U1,D1", "Pens: I1", StrDup(80, "="), "a-row", "b-row"}, lines.Skip(8))

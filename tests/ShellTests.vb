@@ -70,6 +70,15 @@ Public Class ShellTests
         Assert.Equal("7", Saved("Security", "BatchLimit"))
         Assert.Equal("987654321", Contact(1).@Phone)
         Assert.Equal(Site.Form.Config.ContactName, Contact(1).@Name)
+        ' a new server in the settings is the one the next connection goes to
+        Assert.Contains("Data Source=" & SqlServer & ";", Site.Form.Config.SqlConectionString)
+        Try
+            Site.SetSqlServer("127.0.0.1,1")
+            Assert.Contains("Data Source=127.0.0.1,1;", Site.Form.Config.SqlConectionString)
+        Finally
+            Site.SetSqlServer(SqlServer)
+        End Try
+        Assert.Contains("Data Source=" & SqlServer & ";", Site.Form.Config.SqlConectionString)
     End Sub
 
     <Fact>
@@ -142,6 +151,9 @@ Public Class ShellTests
             c.Load(False)
             Assert.Equal("3 - Třetí", c.SiteName)
             Assert.Equal("p3", c.SitePwd)
+            c.Doc.Item("SQL", "SiteId") = "9"
+            c.Load(False)
+            Assert.Equal(0, c.SiteId)
         Finally
             Sql(Site.Name, "DELETE FROM Sites WHERE SiteID>1")
         End Try
@@ -254,6 +266,10 @@ Public Class ShellRulesTests
         Assert.Equal({False, False, False, False, False, False}, {c.DownloadFiles, c.DownloadAllPlatforms, c.ContactConsent, c.IsContactConsentSet, c.IsContactSet, c.ProjectServiceEnabled})
         Assert.True(c.ShowUploader)
         Assert.Equal("1", c.Doc.Item("Security", "Uploader"))
+        Assert.False(c.ForcePigmatic22)
+        Assert.Equal(0, c.DefaultCompatibilityLevelYear)
+        c.Doc.Item("Contact", "Consent") = ""
+        Assert.False(c.ContactConsent)
     End Sub
 
     <Fact>
@@ -271,6 +287,8 @@ Public Class ShellRulesTests
         c.DalroriaVersion = Config.DalroriaVersions.Dalroria22
         Assert.Equal("22", c.Doc.Item("Excel", "Version"))
         Assert.Equal({"2022", "x86"}, {c.ApiVersion, c.Platform.ToString()})
+        c.DalroriaVersion = Config.DalroriaVersions.Dalroria07
+        Assert.Equal(Config.DalroriaVersions.Dalroria07, c.DalroriaVersion)
         c.DownloadFiles = True
         c.ContactConsent = False
         Assert.Equal({"1", "0"}, {c.Doc.Item("Security", "DownloadFiles"), c.Doc.Item("Contact", "Consent")})

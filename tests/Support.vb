@@ -219,6 +219,22 @@ Public Class TestSite
         Return Form
     End Function
 
+    ''' <summary>
+    ''' Changes the SQL server of the main window's config as the settings do (the server dialog,
+    ''' answered OK with the login kept), then names this site's database again.
+    ''' </summary>
+    Public Sub SetSqlServer(ByVal server As String)
+        Using d As New Dialogs
+            d.Expect(Of frmSQLSetup)(Sub(f)
+                                         f.txtSQLVersion.Text = "15.0.2000"
+                                         f.DialogResult = DialogResult.OK
+                                     End Sub)
+            Form.Config.SqlServer = server
+            Assert.Equal(0, d.Pending)
+        End Using
+        Form.Config.SetDbName(Name)
+    End Sub
+
     Public Sub Close()
         If Form IsNot Nothing Then Form.Dispose()
         Form = Nothing

@@ -43,6 +43,24 @@ Public Class LicensedSite
         Throw New ArgumentException(tag)
     End Sub
 
+    ''' <summary>
+    ''' Presses the button with the SQL server out of reach: its question is answered Yes, and the
+    ''' error must be shown in a message box.
+    ''' </summary>
+    Public Sub PressOutOfReach(ByVal tag As String)
+        Try
+            Site.SetSqlServer("127.0.0.1,1")
+            Using d As New Dialogs
+                d.ExpectMessage(DialogResult.Yes)
+                d.ExpectMessage(DialogResult.OK)
+                Press(tag)
+                Assert.Equal(0, d.Pending)
+            End Using
+        Finally
+            Site.SetSqlServer(SqlServer)
+        End Try
+    End Sub
+
     Public Function Scalar(ByVal text As String, ParamArray values() As Object) As Object
         Dim t As DataTable = Sql(Site.Name, text, values)
         Return If(t.Rows.Count = 0, Nothing, t.Rows(0)(0))
@@ -183,5 +201,11 @@ Public Class UsersTests
             Assert.Equal(left, CInt(S.Scalar("SELECT COUNT(*) FROM Authorizations WHERE LoginName='del'")))
         Next
         Assert.DoesNotContain(S.Site.Form.ListView.Items.Cast(Of ListViewItem), Function(i) CStr(i.Tag) = "1\del")
+        ' with the server out of reach the delete shows the error and changes nothing
+        AddUserRow("del")
+        S.Show("users")
+        S.SelectItem("1\del")
+        S.PressOutOfReach("users\delete")
+        Assert.Equal(1, CInt(S.Scalar("SELECT COUNT(*) FROM Users WHERE LoginName='del'")))
     End Sub
 End Class
