@@ -506,8 +506,8 @@ End Sub
 
  <LocalizedCategory(2), LocalizedDisplayName(2, 8), LocalizedDescription(2, 8)> Public Property SqlTimeOut() As String
    Get
-     Dim i As Integer = CInt(Doc.Item("SQL", "TimeOut"))
-     ' A stored 0 means the 30-second default.
+     Dim i As Integer = CInt(Val(Doc.Item("SQL", "TimeOut")))
+     ' A stored 0 or an empty value means the 30-second default.
      If i = 0 Then i = 30
      Return CStr(i)
    End Get
@@ -766,7 +766,7 @@ End Property
 Public Property DownloadAllPlatforms() As Boolean
 	Get
 		' Stored as "1" or "0", and compared numerically.
-		Return CDbl(Doc.Item("Excel", "AllPlatforms")) = 1
+		Return Val(Doc.Item("Excel", "AllPlatforms")) = 1
 	End Get
 	Set(ByVal Value As Boolean)
 		Doc.Item("Excel", "AllPlatforms") = IIf(Value, "1", "0")

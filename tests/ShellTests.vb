@@ -270,6 +270,8 @@ Public Class ShellRulesTests
         Assert.Equal(0, c.DefaultCompatibilityLevelYear)
         c.Doc.Item("Contact", "Consent") = ""
         Assert.False(c.ContactConsent)
+        c.SqlTimeOut = ""
+        Assert.Equal("30", c.SqlTimeOut)
     End Sub
 
     <Fact>
