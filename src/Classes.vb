@@ -160,8 +160,8 @@ Friend Module Tools
 
    Sub DownloadFile(ByVal Path As String, ByVal Folder As String, ByVal File As String, ByVal Target As String, ByVal uploadDate As DateTime, ByVal useNewStorage As Boolean)
 
-      Dim sourceFileName As Object = System.IO.Path.GetTempPath & System.IO.Path.GetFileName(Target)
-      Dim targetFolderName As Object = System.IO.Path.GetDirectoryName(Target)
+      Dim sourceFileName As String = System.IO.Path.GetTempPath & System.IO.Path.GetFileName(Target)
+      Dim targetFolderName As String = System.IO.Path.GetDirectoryName(Target)
 
       If IO.File.Exists(sourceFileName) Then IO.File.Delete(sourceFileName)
 
@@ -195,7 +195,7 @@ Friend Module Tools
    ' Download text file from remote server or from local folder and unzip them
    Function DownloadText(ByVal Path As String, ByVal Folder As String, ByVal File As String, ByVal CodePage As Integer, Optional ByVal Silent As Boolean = False) As String
 
-      Dim ZipName As Object = System.IO.Path.GetTempPath + "bridatia.tmp"
+      Dim ZipName As String = System.IO.Path.GetTempPath + "bridatia.tmp"
       Dim SourceURL As String
 
       If IO.File.Exists(ZipName) Then IO.File.Delete(ZipName)
@@ -223,7 +223,7 @@ Friend Module Tools
       Stream = New ZipInputStream(IO.File.OpenRead(ZipName))
       Stream.GetNextEntry()
 
-      Dim Content As Object
+      Dim Content As String
       Try
          Content = ReadFromBuffer(Stream, CodePage)
       Finally
@@ -365,10 +365,10 @@ Friend Module Tools
 
    Function GetUserName() As String
 
-      Dim UserName As Object = Security.Principal.WindowsIdentity.GetCurrent().Name
+      Dim UserName As String = Security.Principal.WindowsIdentity.GetCurrent().Name
 
       If UserName.Contains("\") Then
-         Dim Parts As Object = UserName.Split("\")
+         Dim Parts As String() = UserName.Split("\")
          GetUserName = Parts(Parts.GetUpperBound(0))
       Else
          Return UserName
@@ -415,31 +415,31 @@ Friend Module Tools
    End Function
 
    Function GetHtml(ByVal content As String, Config As Config)
-      Dim P As String
+      Dim Copyright As String
       If Not String.IsNullOrEmpty(Config.ApplicationPath) AndAlso Config.ApplicationPath.ToLower.Contains("pigmatic") Then
-         P = My.Resources.Resource.CopyrightRalvorio
+         Copyright = My.Resources.Resource.CopyrightRalvorio
       Else
-         P = My.Resources.Resource.CopyrightDalroria
+         Copyright = My.Resources.Resource.CopyrightDalroria
       End If
-      Return GetHtml(String.Format(content, Config.DatabaseName, Config.ContactName, Config.ContactEmail, Config.ContactPhone)) + P
+      Return GetHtml(String.Format(content, Config.DatabaseName, Config.ContactName, Config.ContactEmail, Config.ContactPhone)) + Copyright
    End Function
 
    Function GetSqlVersion(ByVal CompatibilityLevel As Integer) As Short
 
       Select Case CompatibilityLevel
-         Case 100
+         Case SqlCompatibilityLevel.SQL_2008
             Return 2008
-         Case 110
+         Case SqlCompatibilityLevel.SQL_2012
             Return 2012
-         Case 120
+         Case SqlCompatibilityLevel.SQL_2014
             Return 2014
-         Case 130
+         Case SqlCompatibilityLevel.SQL_2016
             Return 2016
-         Case 140
+         Case SqlCompatibilityLevel.SQL_2017
             Return 2017
-         Case 150
+         Case SqlCompatibilityLevel.SQL_2019
             Return 2019
-         Case 160
+         Case SqlCompatibilityLevel.SQL_2022
             Return 2022
          Case Else
             Return 0
@@ -452,8 +452,7 @@ Friend Module Tools
 #Region " File IO "
 
    Function GetFileMD5(ByVal path As String) As String
-      Dim Result As String = GetFileMD5(New FileInfo(path))
-      Return Result
+      Return GetFileMD5(New FileInfo(path))
    End Function
 
    Function GetFileMD5(ByVal F As FileInfo) As String

@@ -46,7 +46,7 @@ Public Class LngTools
     ''' extract no satellite file.
     ''' </summary>
     Public Shared Sub ExtractResource(ByVal lng As Languages)
-        Dim applicationDate As Date = CType(File.GetLastWriteTime(Reflection.Assembly.GetExecutingAssembly.Location), Date)
+        Dim applicationDate As Date = File.GetLastWriteTime(Reflection.Assembly.GetExecutingAssembly.Location)
 
         TryCreateFileFromRessource("", "ICSharpCode.SharpZipLib.dll", My.Resources.Resource.SharpZipLib)
         TryCreateFileFromRessource("", "Microsoft.Web.Services3.dll", My.Resources.Resource.WSE30)
@@ -76,7 +76,7 @@ Public Class LngTools
     Private Shared Function IsOlder(ByVal fileName As String, Optional ByVal assembyDate As Date? = Nothing) As Boolean
         If assembyDate IsNot Nothing Then
             ' Dates are compared by day only, so a file from the same day counts as current.
-            Return (Tools.FixDate(CDate(File.GetLastWriteTime(fileName)), Tools.DateAccuracy.Day) < Tools.FixDate(assembyDate.Value, Tools.DateAccuracy.Day))
+            Return (Tools.FixDate(File.GetLastWriteTime(fileName), Tools.DateAccuracy.Day) < Tools.FixDate(assembyDate.Value, Tools.DateAccuracy.Day))
         End If
         Return False
     End Function
