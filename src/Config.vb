@@ -28,7 +28,7 @@ Private _pDefaultCompatibilityLevel As SqlCompatibilityLevel
 
 Friend PDbVersion As String
 
-Private pInstalledFrameworks As String  'Lang.NET naistalovane frameworky
+Private pInstalledFrameworks As String  '.NET naistalovane frameworky
 Private pIsNET9Installed As Boolean 'evidence instalace Net framework 9.0
 
 Public Enum SqlCompatibilityLevel
@@ -98,7 +98,7 @@ End Enum
  End Function
 
  Private Function LoadSites() As List(Of SiteInfo)
-	Dim siteNumberString As Object = Doc.Item("SQL", "SiteId")
+	Dim siteNumberString As String = Doc.Item("SQL", "SiteId")
 	Dim siteNumber As Short
    Dim sqlCommandText As String
 
@@ -149,7 +149,7 @@ End Enum
 ''' for the configured Platform is read. A missing key is reported as "nothing", and any other
 ''' failure as the exception message.
 ''' </summary>
-Private Sub LoadFrameworks()     'Lang.NET naistalovane frameworky
+Private Sub LoadFrameworks()     '.NET naistalovane frameworky
 	pInstalledFrameworks = ""
 	pIsNET9Installed = False
 	Dim installedFrameworks As String = ""
@@ -332,7 +332,7 @@ End Sub
          form.txtSQLLogin.Text = SqlUser
          form.txtSQLPassword.Text = SqlPassword
        End If
-       If pForm IsNot Nothing AndAlso form.ShowDialog(CType(pForm, Windows.Forms.IWin32Window)) = Windows.Forms.DialogResult.OK Then
+       If pForm IsNot Nothing AndAlso form.ShowDialog(pForm) = Windows.Forms.DialogResult.OK Then
          Doc.Item("SQL", "ServerName") = form.txtSQLServer.Text
          SqlUser = form.txtSQLLogin.Text
          SqlPassword = form.txtSQLPassword.Text
@@ -571,9 +571,9 @@ End Property
 
  <LocalizedCategory(3), LocalizedDisplayName(3, 2), LocalizedDescription(3, 2)> Public Property Platform() As Platforms
    Get
-     Dim version As String = Doc.Item("Excel", "Platform")
+     Dim platformName As String = Doc.Item("Excel", "Platform")
 
-     Select Case version
+     Select Case platformName
        Case "x86"
          Return Platforms.x86
 
@@ -926,8 +926,7 @@ End Property
 
  <Browsable(False)> Public Property InstallStatus() As String
    Get
-     Dim i As String = Doc.Item("Install", "Status")
-     Return i
+     Return Doc.Item("Install", "Status")
    End Get
    Set(ByVal Value As String)
      Doc.Item("Install", "Status") = Value

@@ -383,7 +383,7 @@ Public Class MainForm
 #Region " data files "
   Public Function OpenXmlDoc(ByRef Path As String, ByVal DocType As DocTypes, Optional ByVal s1 As String = "", Optional ByVal s2 As String = "", Optional ByVal s3 As String = "") As XmlDocument
     Dim ret As XmlDocument = New XmlDocument
-    Dim id As Object = String.Empty
+    Dim url As String = String.Empty
     Dim msg As String
     Dim i As Integer
     Dim s As String = ""
@@ -413,7 +413,7 @@ Public Class MainForm
         Path = String.Format("http://{0}/files", Me.Config.WebServer)
       Case DocTypes.SignedHash
         With Config
-          id = String.Format("http://{0}/xml/GetSignedHash.aspx?id={1}&pwd={2}&value={3}&description={4}", .WebServer, .SiteId, .SitePwd, s1, s2)
+          url = String.Format("http://{0}/xml/GetSignedHash.aspx?id={1}&pwd={2}&value={3}&description={4}", .WebServer, .SiteId, .SitePwd, s1, s2)
         End With
         Path = ""
       Case Else
@@ -421,19 +421,19 @@ Public Class MainForm
     End Select
     If Config.DownloadFiles Then Path = "#save#"
 
-    If String.IsNullOrEmpty(id) Then
-      id = s
+    If String.IsNullOrEmpty(url) Then
+      url = s
       msg = My.Resources.Resource.MsgConnectingWith & " " & Me.Config.WebServer
       Me.Refresh()
       i = Log.WriteLine(msg & vbTab, ILogWriter.LineStyle.Proggress)
     End If
 
-    If id.EndsWith("\*.data") Then
+    If url.EndsWith("\*.data") Then
       Dim b As System.Text.StringBuilder = New Text.StringBuilder
       Dim buf As String
       Dim f As String
       b.AppendLine("<DataFiles Database=""PIGMATIC"" Err="""">")
-      Dim ff() As String = IO.Directory.GetFiles(id.Substring(0, Len(id) - 6), "*.data")
+      Dim ff() As String = IO.Directory.GetFiles(url.Substring(0, Len(url) - 6), "*.data")
       For Each f In ff
         Dim sr As IO.StreamReader = IO.File.OpenText(f)
         Do While sr.EndOfStream = False
@@ -447,7 +447,7 @@ Public Class MainForm
       b.AppendLine("</DataFiles>")
       ret.LoadXml(b.ToString)
     Else
-      ret.Load(id)
+      ret.Load(url)
     End If
 
     s = ret.SelectSingleNode("/*").Attributes("Err").Value
@@ -756,7 +756,6 @@ Public Class MainForm
     Dim XmlDoc As XmlDocument = New XmlDocument
     Dim filename As String = My.Application.Info.DirectoryPath & "\" & My.Application.Info.AssemblyName
     Dim node As XmlNode
-    Dim x As String
     Dim Preview As Boolean = False
 
     If ClearLog Then Log.Clear()
@@ -769,9 +768,7 @@ Public Class MainForm
       Return False
     End Try
 
-    x = "/FileName/File[@IsFinal='1']"
-
-    node = XmlDoc.SelectSingleNode(x)
+    node = XmlDoc.SelectSingleNode("/FileName/File[@IsFinal='1']")
 
     If node Is Nothing Then
       Log.WriteLine(My.Resources.Resource.LogNewVersionTestingFailed, ILogWriter.LineStyle.Err)
