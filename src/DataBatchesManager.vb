@@ -28,8 +28,8 @@ Public Class DataBatchesManager
         Dim doc As New XmlDocument
         doc.XmlResolver = Nothing
         Try
-            Dim Connection = String.Format("http://{0}/xml/datasources.aspx?id={1}&pwd={2}&db={3}", pConfig.WebServer, pConfig.SiteId, pConfig.SitePwd, DatabaseName)
-            doc.Load(Connection)
+            Dim Url = String.Format("http://{0}/xml/datasources.aspx?id={1}&pwd={2}&db={3}", pConfig.WebServer, pConfig.SiteId, pConfig.SitePwd, DatabaseName)
+            doc.Load(Url)
             Dim Node As XmlNode
             Dim AddDataSourceForm As New frmAddDataSource
             Dim Item As ListViewItem
@@ -123,7 +123,7 @@ Public Class DataBatchesManager
 #Region "Output"
 
     Public Sub CreateDataBatch(ByVal DatabaseName As String, ByVal DatabaseFileName As String)
-        Dim Count As Integer
+        Dim LogLine As Integer
         Dim FileZipCreated As Boolean
         Dim LastRow As Integer = 0
         Dim FirstRow As Integer = 0
@@ -206,7 +206,7 @@ Public Class DataBatchesManager
 
         If BatchValid Then
             'Check on first row
-            Count = pLog.WriteLine(My.Resources.Resource.LogBatchContinuityTest & vbTab, ILogWriter.LineStyle.Description)
+            LogLine = pLog.WriteLine(My.Resources.Resource.LogBatchContinuityTest & vbTab, ILogWriter.LineStyle.Description)
             If FirstRow = 0 AndAlso LastRowNumber = 0 Then
                 pLog.WriteLine(My.Resources.Resource.LogBatchFirstRow & vbTab & "OK", ILogWriter.LineStyle.Proggress)
             Else
@@ -250,11 +250,11 @@ Public Class DataBatchesManager
             End If
         End If
         If BatchValid Then
-            pLog.WriteLine("OK", ILogWriter.LineStyle.Description, Count, False, False)
+            pLog.WriteLine("OK", ILogWriter.LineStyle.Description, LogLine, False, False)
             Directory.CreateDirectory(pConfig.BatchesPath)
             sFileName = Path.Combine(pConfig.BatchesPath, DatabaseName & "_" & Format(fId, "0000") & "_" & Format(CurrentBatchNumber, "0000") & ".txt")
             Dim LineCount As Integer
-            Count = pLog.WriteLine(My.Resources.Resource.LogBatchCreating, ILogWriter.LineStyle.Description)
+            LogLine = pLog.WriteLine(My.Resources.Resource.LogBatchCreating, ILogWriter.LineStyle.Description)
             pLog.WriteLine(My.Resources.Resource.LogBatchCreateFile & " " & sFileName & vbTab, ILogWriter.LineStyle.Proggress)
             Dim Writer As New StreamWriter(sFileName)
             pLog.WriteLine(My.Resources.Resource.LogBatchCreateFile & " " & sFileName & vbTab & "OK", ILogWriter.LineStyle.Proggress, -2, True)
@@ -330,7 +330,7 @@ Public Class DataBatchesManager
                     Cmd.Connection.Close()
                 End Try
                 Cmd = Nothing
-                pLog.WriteLine("OK" & vbTab & "OK", ILogWriter.LineStyle.Description, Count)
+                pLog.WriteLine("OK" & vbTab & "OK", ILogWriter.LineStyle.Description, LogLine)
             Catch ex As Exception
                 pLog.WriteLine(ex.Message, ILogWriter.LineStyle.Err)
             Finally
@@ -367,11 +367,11 @@ Public Class DataBatchesManager
     Private Function CompressBatch(ByVal FileName As String) As String
         Dim fPath As String = Path.GetDirectoryName(FileName)
         Dim fName As String = Path.GetFileNameWithoutExtension(FileName)
-        Dim zName As Object = fPath & "\" & fName & ".zip"
+        Dim ZipFileName As String = fPath & "\" & fName & ".zip"
         Dim Zip As New ICSharpCode.SharpZipLib.Zip.FastZip
-        Zip.CreateZip(zName, fPath, False, fName & ".txt", "")
+        Zip.CreateZip(ZipFileName, fPath, False, fName & ".txt", "")
         File.Delete(FileName)
-        Return zName
+        Return ZipFileName
     End Function
 
     Private Function DbSetExclusive(ByVal DatabaseName As String, ByVal Value As Boolean) As Boolean
@@ -420,9 +420,9 @@ Public Class DataBatchesManager
     End Function
 
     Private Function DbCheckSum(ByVal DatabaseName As String, ByVal SiteID As Integer, ByVal Silent As Boolean) As String
-        Dim Count As Integer
+        Dim LogLine As Integer
         If Not Silent Then
-            Count = pLog.WriteLine(My.Resources.Resource.CheckSumCalculation & vbTab, ILogWriter.LineStyle.Description)
+            LogLine = pLog.WriteLine(My.Resources.Resource.CheckSumCalculation & vbTab, ILogWriter.LineStyle.Description)
         End If
         Dim Cmd = pConfig.SqlCommand
         Try
@@ -440,7 +440,7 @@ Public Class DataBatchesManager
             Dim CheckSumList = Replace(CheckSumValue, ",", vbCrLf)
             CheckSumList = Replace(CheckSumList, "_", vbTab)
             If Not Silent Then
-                pLog.WriteLine("OK", ILogWriter.LineStyle.Description, Count)
+                pLog.WriteLine("OK", ILogWriter.LineStyle.Description, LogLine)
                 pLog.WriteLine(CheckSumList, ILogWriter.LineStyle.Proggress)
             End If
             Return "CheckSumVersion: " & CheckSumVersion & vbCrLf & _
@@ -565,7 +565,7 @@ Public Class DataBatchesManager
         'Register batch files at the service and prepare them for upload
         Try
             Uploader.UploadInfos.Clear()
-            Dim nfo(0) As Dalroria.FileInfo
+            Dim FileInfos(0) As Dalroria.FileInfo
             Dim id As Integer = 0
             For Each BatchName In files
                 Dim bFullPath As String = DirectoryPath & "\" & BatchName
@@ -575,9 +575,9 @@ Public Class DataBatchesManager
                 upInfo.SourceFileType = "zip"
                 upInfo.FileName = BatchName & ".zip"
                 upInfo.FileNameUID = Guid.NewGuid
-                nfo(0) = New Dalroria.FileInfo
+                FileInfos(0) = New Dalroria.FileInfo
                 Dim p() As String = BatchName.Split("_")
-                With nfo(0)
+                With FileInfos(0)
                     .FileName = p(0) & "_" & p(2)
                     .FilePath = "Site_" & p(1)
                     .StorageName = "DATA_" & p(0)
@@ -586,8 +586,8 @@ Public Class DataBatchesManager
                     .Description = ""
                     .FileNameUID = upInfo.FileNameUID
                 End With
-                ProjectService.NewFiles(nfo)
-                upInfo.FileNameUID = nfo(0).FileNameUID
+                ProjectService.NewFiles(FileInfos)
+                upInfo.FileNameUID = FileInfos(0).FileNameUID
                 Uploader.UploadInfos.Add(upInfo)
                 id += 1
             Next

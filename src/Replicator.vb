@@ -36,14 +36,14 @@ Public Class Replicator
         End Set
     End Property
     Public Sub AddSite(ByVal SiteID As Integer, ByVal Client As String, ByVal Site As String, ByVal LastBatch As Integer, ByVal LastRow As Integer)
-        Dim In1 As New SiteInfo
+        Dim Info As New SiteInfo
 
-        In1.SiteID = SiteID
-        In1.LastBatch = LastBatch
-        In1.LastRow = LastRow
-        In1.Client = Client
-        In1.Site = Site
-        pSites.Add(In1.SiteID, In1)
+        Info.SiteID = SiteID
+        Info.LastBatch = LastBatch
+        Info.LastRow = LastRow
+        Info.Client = Client
+        Info.Site = Site
+        pSites.Add(Info.SiteID, Info)
     End Sub
 
     Public Overloads Overrides Sub Start(ByRef BW As System.ComponentModel.BackgroundWorker)
@@ -61,22 +61,22 @@ Public Class Replicator
             If XmlDoc.SelectSingleNode("/DataFiles/@UseNewStorage") IsNot Nothing Then
                 UseNewStorage = True
             End If
-            For Each In1 As SiteInfo In pSites.Values
-                Dim query As String = String.Format("/DataFiles/DataFile[@Site={0} and @Batch>{1}]", In1.SiteID, In1.LastBatch)
+            For Each Info As SiteInfo In pSites.Values
+                Dim query As String = String.Format("/DataFiles/DataFile[@Site={0} and @Batch>{1}]", Info.SiteID, Info.LastBatch)
                 Dim ImportCount As Integer = 0
                 Dim MaxCount As Integer = XmlDoc.SelectNodes(query).Count
                 Dim CompleteCount As Integer = MaxCount
                 If MaxCount > pConfig.BatchLimit And pGetCount IsNot Nothing Then
-                    MaxCount = pGetCount.Invoke(MaxCount, In1.Site, In1.Client)
+                    MaxCount = pGetCount.Invoke(MaxCount, Info.Site, Info.Client)
                 End If
                 For Each BatchNode As XmlNode In XmlDoc.SelectNodes(query)
-                    ImportBatch(In1.SiteID, CInt(BatchNode.Attributes("Batch").Value), BatchNode.Attributes("Source").Value, CDate(BatchNode.Attributes("Date").Value), UseNewStorage)
+                    ImportBatch(Info.SiteID, CInt(BatchNode.Attributes("Batch").Value), BatchNode.Attributes("Source").Value, CDate(BatchNode.Attributes("Date").Value), UseNewStorage)
                     ImportCount += 1
                     i += 1
                     If ImportCount = MaxCount Then Exit For
                 Next
 
-                If ImportCount = CompleteCount AndAlso In1.SiteID = CDbl(DbSiteID) Then
+                If ImportCount = CompleteCount AndAlso Info.SiteID = CDbl(DbSiteID) Then
                     With pConfig.SqlCommand
                         .Connection.Open()
                         .Connection.ChangeDatabase(DbPhysicalName)
@@ -285,9 +285,9 @@ Public Class Replicator
             Progress(String.Format(My.Resources.Resource.LogProccessingCommands, vbTab, mDataTable.Rows.Count), ILogWriter.LineStyle.Proggress)
             Command.Transaction = Command.Connection.BeginTransaction
 
-            Dim l1() As String = TablesList.Split(CChar(","))
+            Dim TableNames() As String = TablesList.Split(CChar(","))
             Dim tc As Integer = 0
-            For Each Table As String In l1
+            For Each Table As String In TableNames
 
                 Command.CommandText = "ALTER TABLE " & Table & " DISABLE TRIGGER ALL"
                 Command.ExecuteNonQuery()
@@ -332,11 +332,11 @@ Public Class Replicator
                         RepairPigmaticErrorInCommandName(CommandMame)
                     End If
 
-                    Dim LineIsFound As DataRow = mDataTable.Rows.Find(CommandMame)
-                    If LineIsFound Is Nothing Then
+                    Dim CommandRow As DataRow = mDataTable.Rows.Find(CommandMame)
+                    If CommandRow Is Nothing Then
                         Throw New Exception(String.Format(My.Resources.Resource.LogCommandNotFoundException, CommandMame))
                     Else
-                        CommandText = CStr(LineIsFound(1))
+                        CommandText = CStr(CommandRow(1))
                         If (AddCheckSum) Then
                             RepairPigmaticErrorInCommandText(CommandMame, CommandText)
                         End If
@@ -389,7 +389,7 @@ Public Class Replicator
             End If
 
             tc = 0
-            For Each Table As String In l1
+            For Each Table As String In TableNames
                 Command.CommandText = "ALTER TABLE " & Table & " ENABLE TRIGGER ALL"
                 Command.ExecuteNonQuery()
                 Command.CommandText = ""
@@ -577,7 +577,7 @@ Public Class Replicator
         Dim i, j As Integer
         Dim c As String
         Dim InsideQuote As Boolean
-        Dim SplittingD1 As String = Source
+        Dim OriginalSource As String = Source
         Source &= ","
 
         Dim ColumnCount As Integer = 0
@@ -602,7 +602,7 @@ Public Class Replicator
             If Reader.Peek >= 0 Then
                 a.Clear()
                 b.Clear()
-                SplitQuotedString(Reader, SplittingD1 & vbCrLf & Reader.ReadLine, a, b)
+                SplitQuotedString(Reader, OriginalSource & vbCrLf & Reader.ReadLine, a, b)
             Else
                 Throw New Exception("Syntax error " & Source)
             End If

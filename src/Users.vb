@@ -300,11 +300,11 @@ Public Class Users
             Bytes(i) = CByte(Asc(Password.Substring(i, 1)))
         Next
 
-        Dim ob As New System.Security.Cryptography.MD5CryptoServiceProvider
-        Dim x As Byte() = ob.ComputeHash(Bytes)
+        Dim md5 As New System.Security.Cryptography.MD5CryptoServiceProvider
+        Dim hash As Byte() = md5.ComputeHash(Bytes)
 
-        For i As Integer = 0 To x.Length - 1
-            ByteVal = x(i)
+        For i As Integer = 0 To hash.Length - 1
+            ByteVal = hash(i)
             sReturn += Right("0" & ByteVal.ToString("x"), 2)
         Next
 
