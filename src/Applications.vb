@@ -195,7 +195,7 @@ Public Class Applications
               "    LEFT OUTER Join Resources R1 ON R1.ResCode = A.ApplicationCode AND R1.AppCode='Applications' AND R1.LngCode=" & LngCode & _
               "    LEFT OUTER Join Resources R2 ON R2.ResCode = A.ApplicationCode + '_DESC' AND R2.AppCode='Applications' AND R2.LngCode=" & LngCode
 
-        Dim tbl As Object = LoadTable(Sql)
+        Dim tbl As DataTable = LoadTable(Sql)
         tbl.PrimaryKey = New DataColumn() {tbl.Columns(0)}
         If Parent.Config.ForcePigmatic22 Then
             Dim row As DataRow = tbl.Rows.Find("PIG")
@@ -276,7 +276,7 @@ Public Class Applications
     End Function
 
     Private Function LoadTable(ByVal Sql As String) As DataTable
-        Dim da As Object = New SqlDataAdapter(Sql, Parent.Config.SqlConnection)
+        Dim da As SqlDataAdapter = New SqlDataAdapter(Sql, Parent.Config.SqlConnection)
         Dim tbl As New DataTable
         da.Fill(tbl)
         Return tbl
@@ -519,7 +519,7 @@ Public Class Applications
                     pCurrentDB = strs(2)
 
                     If pCurrentDB.Contains(".") Then
-                        Dim db As Object = pCurrentDB.Split(".")
+                        Dim db As String() = pCurrentDB.Split(".")
                         pCurrentDB = db(0)
                         pCurrentSchema = db(1)
 
@@ -782,10 +782,10 @@ Public Class Applications
                             Return True
 
                         Case "updatedb"
-                            Dim AppCode As Object = pCurrentApp
-                            Dim AppVersion As Object = DalroriaApplications.Rows.Find(AppCode).Item("ApplicationVersion").ToString
-                            Dim DbFileName As Object = Parent.ListView.SelectedItems(0).SubItems(1).Text
-                            Dim SqlVersion As Object = Parent.ListView.SelectedItems(0).SubItems(4).Text
+                            Dim AppCode As String = pCurrentApp
+                            Dim AppVersion As String = DalroriaApplications.Rows.Find(AppCode).Item("ApplicationVersion").ToString
+                            Dim DbFileName As String = Parent.ListView.SelectedItems(0).SubItems(1).Text
+                            Dim SqlVersion As String = Parent.ListView.SelectedItems(0).SubItems(4).Text
                             If String.IsNullOrEmpty(pCurrentSchema) Then
                                 Update(AppCode, AppVersion, DbFileName, "", SqlVersion, "Update", True, True, True, True)
                             Else
@@ -1450,7 +1450,7 @@ Public Class Applications
             Dim tmp As String
             Dim root As XmlElement
 
-            Dim strs As String
+            Dim Batch As String
             Dim Err As String
 
             Dim TmpList As ArrayList
@@ -1525,10 +1525,10 @@ Public Class Applications
 
                 'nactou se atributy
 
-                strs = node1.Attributes("Batch").Value
+                Batch = node1.Attributes("Batch").Value
                 Dim FileNameBatch As String = node1.Attributes("Source").Value.Split("\")(1)
 
-                tmp = My.Resources.Resource.BatchDownloading & " " & strs
+                tmp = My.Resources.Resource.BatchDownloading & " " & Batch
                 Parent.Log.WriteLine(tmp, ILogWriter.LineStyle.Proggress, -1, False, False)
 
                 If File.Exists(Path & "\Data\" & TempPath & "\" & FileNameBatch & ".zip") Then
@@ -1747,18 +1747,18 @@ Public Class Applications
                     Dim extMdfFile As String = Parent.Config.DatabaseExternalPath & "\" & DbName & ".mdf"
                     Dim extLdfFile As String = Parent.Config.DatabaseExternalPath & "\" & DbName & "_log.ldf"
                     If File.Exists(extMdfFile) Then
-                        Dim num As Integer = 0
-                        Do While File.Exists(extMdfFile & ".old" & IIf(num = 0, "", num))
-                            num += 1
+                        Dim oldIndex As Integer = 0
+                        Do While File.Exists(extMdfFile & ".old" & IIf(oldIndex = 0, "", oldIndex))
+                            oldIndex += 1
                         Loop
-                        File.Move(extMdfFile, extMdfFile & ".old" & IIf(num = 0, "", num))
+                        File.Move(extMdfFile, extMdfFile & ".old" & IIf(oldIndex = 0, "", oldIndex))
                     End If
                     If File.Exists(extLdfFile) Then
-                        Dim num As Integer = 0
-                        Do While File.Exists(extLdfFile & ".old" & IIf(num = 0, "", num))
-                            num += 1
+                        Dim oldIndex As Integer = 0
+                        Do While File.Exists(extLdfFile & ".old" & IIf(oldIndex = 0, "", oldIndex))
+                            oldIndex += 1
                         Loop
-                        File.Move(extLdfFile, extLdfFile & ".old" & IIf(num = 0, "", num))
+                        File.Move(extLdfFile, extLdfFile & ".old" & IIf(oldIndex = 0, "", oldIndex))
                     End If
                 End If
 
@@ -1993,7 +1993,7 @@ Public Class Applications
             Exit Sub
         End If
 
-        Dim a As Integer = Parent.Log.WriteLine(My.Resources.Resource.BackupLog, ILogWriter.LineStyle.Description, -1, False, False)
+        Dim LogLine As Integer = Parent.Log.WriteLine(My.Resources.Resource.BackupLog, ILogWriter.LineStyle.Description, -1, False, False)
         Parent.Log.WriteLine("", ILogWriter.LineStyle.Description, -1, False, False)
 
         Dim TmpCommand As New SqlCommand
@@ -2009,7 +2009,7 @@ Public Class Applications
             d = DateAndTime.Timer()
             TmpCommand.ExecuteNonQuery()
             d = DateAndTime.Timer() - d
-            Parent.Log.WriteLine(vbTab & "OK", ILogWriter.LineStyle.Description, a, False, False)
+            Parent.Log.WriteLine(vbTab & "OK", ILogWriter.LineStyle.Description, LogLine, False, False)
             BackupCompleteTempPath = System.IO.Path.Combine(ExternalPath, "Backup.bak")
 
 
@@ -2245,7 +2245,7 @@ Public Class Applications
                 .Connection.Open()
                 .Connection.ChangeDatabase("master")
                 .Connection.FireInfoMessageEventOnUserErrors = True
-                .CommandTimeout = CType("600", Integer)
+                .CommandTimeout = 600
                 con = .Connection
 
                 .CommandText = NewSql1
@@ -2294,7 +2294,7 @@ Public Class Applications
                 .Connection.Open()
                 .Connection.ChangeDatabase(db)
                 .Connection.FireInfoMessageEventOnUserErrors = True
-                .CommandTimeout = CType("600", Integer)
+                .CommandTimeout = 600
                 con = .Connection
                 desc = CStr(.ExecuteScalar)
                 .CommandText = "SELECT compatibility_level FROM sys.databases where name=@Name"
@@ -2343,7 +2343,7 @@ Public Class Applications
                 .Connection.Open()
                 .Connection.ChangeDatabase(db)
                 .Connection.FireInfoMessageEventOnUserErrors = True
-                .CommandTimeout = CType("600", Integer)
+                .CommandTimeout = 600
                 con = .Connection
                 If newscl <> "" AndAlso newscl <> scl Then
                     .CommandText = String.Format("ALTER DATABASE {0} SET COMPATIBILITY_LEVEL = {1}", db, newscl)
@@ -2374,9 +2374,9 @@ Public Class Applications
     Public Sub DeleteDB()
         Dim dbname As String = Parent.ListView.SelectedItems(0).SubItems.Item(1).Text
         Dim SavedContent As String = CStr(Parent.ListView.SelectedItems(0).Tag)
-        Dim a As Integer
+        Dim LogLine As Integer
 
-        a = Parent.Log.WriteLine(My.Resources.Resource.DeletingDbTitle & " " & dbname, ILogWriter.LineStyle.Description, -1, False, False)
+        LogLine = Parent.Log.WriteLine(My.Resources.Resource.DeletingDbTitle & " " & dbname, ILogWriter.LineStyle.Description, -1, False, False)
 
         'potvrzeni
         If MsgBox(String.Format(My.Resources.Resource.DeletingDbQuestion, dbname), MsgBoxStyle.YesNo Or MsgBoxStyle.Question) = MsgBoxResult.No Then
@@ -2412,7 +2412,7 @@ Public Class Applications
             TmpCommand.Parameters.AddWithValue("@N", dbname)
 
             TmpCommand.ExecuteNonQuery()
-            Parent.Log.WriteLine(vbTab & "OK", ILogWriter.LineStyle.Description, a, False, False)
+            Parent.Log.WriteLine(vbTab & "OK", ILogWriter.LineStyle.Description, LogLine, False, False)
 
         Catch ex As Exception
             Parent.Log.WriteLine(ex.Message, ILogWriter.LineStyle.Err, -1, False, False)

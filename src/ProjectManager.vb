@@ -836,11 +836,11 @@ Public Class ProjectManager
                                     aBuild = pCurrentDB.Split(".")(1)
                                 End If
 
-                                Dim CurrentVersion As Object = Updater.GetDbVersion(Parent.Config, Db, aBuild)
+                                Dim CurrentVersion As Version = Updater.GetDbVersion(Parent.Config, Db, aBuild)
                                 ' No stored version is treated as 0.0.0, so any parsed Build
                                 ' is newer and the prompt appears.
                                 If CurrentVersion Is Nothing Then CurrentVersion = New Version(0, 0, 0)
-                                If Build > CType(CurrentVersion, Version) AndAlso MsgBox(String.Format("Set version of database {0}{1}to {2}?", Db, vbCrLf, Build), MsgBoxStyle.YesNo, "Update copleted") = MsgBoxResult.Yes Then
+                                If Build > CurrentVersion AndAlso MsgBox(String.Format("Set version of database {0}{1}to {2}?", Db, vbCrLf, Build), MsgBoxStyle.YesNo, "Update copleted") = MsgBoxResult.Yes Then
                                     If Updater.GetDbVersion(Parent.Config, Db, aBuild) Is Nothing Then
                                         ' Version.ToString(3) needs at least three components;
                                         ' a two-part build such as "2.1" throws
@@ -1260,7 +1260,7 @@ Public Class ProjectManager
         ' The sorter is detached while rows are added, so each Add does not trigger a resort,
         ' and it is restored at the end. For a path outside the project the list stays empty
         ' and the sorter stays detached.
-        Dim tVar As Object = Parent.ListView.ListViewItemSorter
+        Dim aSorter As IComparer = Parent.ListView.ListViewItemSorter
         With Parent.ListView
             .Items.Clear()
             .Columns.Clear()
@@ -1314,7 +1314,7 @@ Public Class ProjectManager
                     For Each aFile As XmlNode In pFiles.SelectNodes("/Scripts/Script")
                         If pCurrentDB = aFile.Attributes("DatabaseName").Value AndAlso DbPath = aFile.Attributes("Folder").Value Then
                             H.SourceNode = aFile
-                            Dim _tmp As ListViewItem = H.CreateItem
+                            Dim aLvi As ListViewItem = H.CreateItem
                             If H.IsTest Then
                                 ' The key must match what SetTestResult builds from tSQLt
                                 ' class and case names. For example FilePath "Tests\Orders"
@@ -1323,11 +1323,11 @@ Public Class ProjectManager
                                 Dim TestName As String = H.FilePath.Substring(6) & "." & H.DisplayName
                                 If pTestResults.ContainsKey(TestName) Then
                                     Dim testResult As String = pTestResults(TestName)
-                                    _tmp.SubItems("Result").Text = testResult
+                                    aLvi.SubItems("Result").Text = testResult
                                     If testResult = "Success" Then
-                                        _tmp.SubItems("Result").ForeColor = Color.Green
+                                        aLvi.SubItems("Result").ForeColor = Color.Green
                                     Else
-                                        _tmp.SubItems("Result").ForeColor = Color.Red
+                                        aLvi.SubItems("Result").ForeColor = Color.Red
                                     End If
                                 End If
                             End If
@@ -1401,7 +1401,7 @@ Public Class ProjectManager
                 End With
             End If
 
-            Parent.ListView.ListViewItemSorter = tVar
+            Parent.ListView.ListViewItemSorter = aSorter
         End If
     End Sub
 
@@ -1651,13 +1651,13 @@ Public Class ProjectManager
         Dim StartTime As Double = DateAndTime.Timer
         Dim aResult As Integer = 0
 
-        Dim D As Object = "http://" & Parent.Config.WebServer & "/files"
+        Dim aUrl As String = "http://" & Parent.Config.WebServer & "/files"
 
         Select Case State
             Case "Old", "Missing"
                 Parent.Log.WriteLine("downloading", ILogWriter.LineStyle.Proggress, ProggresPos, True)
                 Try
-                    Tools.DownloadFile(D, Folder, File, Target, Nothing, False)
+                    Tools.DownloadFile(aUrl, Folder, File, Target, Nothing, False)
                     StartTime = DateAndTime.Timer() - StartTime
                     Parent.Log.WriteLine(StartTime.ToString("downloaded (0.0 s.)"), ILogWriter.LineStyle.Description, ProggresPos, True)
                     aResult = 1
@@ -2011,9 +2011,9 @@ Public Class ProjectManager
     Public Function RemoveFiles() As Boolean
         If Parent.ListView.SelectedItems.Count = 0 Then Return False
 
-        Dim SQL As New StringBuilder
-        SQL.AppendLine("Delete selected files?")
-        SQL.AppendLine()
+        Dim aMessage As New StringBuilder
+        aMessage.AppendLine("Delete selected files?")
+        aMessage.AppendLine()
         Dim aList As New ArrayList
         Dim aTag As String
         Dim LogIndex As Integer
@@ -2024,13 +2024,13 @@ Public Class ProjectManager
             If aTag <> "" Then Throw New Exception("Unable to remove checked file")
             If Left(I.Tag, 9) <> "DISABLED_" Then
                 aList.Add(I.Tag)
-                SQL.AppendLine(I.Text)
+                aMessage.AppendLine(I.Text)
             End If
             Parent.Log.WriteLine(I.SubItems.Item("FileState").Tag, ILogWriter.LineStyle.Proggress)
         Next
         Parent.Log.WriteLine("OK", ILogWriter.LineStyle.Message, LogIndex)
         If aList.Count > 0 Then
-            If MsgBox(SQL.ToString(), MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "") = MsgBoxResult.No Then Throw New OperationCanceledException
+            If MsgBox(aMessage.ToString(), MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "") = MsgBoxResult.No Then Throw New OperationCanceledException
             LogIndex = Parent.Log.WriteLine("Sending remove requests:" & vbTab, ILogWriter.LineStyle.Message)
             Try
                 ProjectService.RemoveFiles(aList.ToArray(GetType(String)))
@@ -2331,7 +2331,7 @@ Public Class ProjectManager
         ' order the scripts. The file itself is never emitted.
         Dim BuildFilePath As String = System.IO.Path.Combine(Path, "build_order.sql")
         If File.Exists(BuildFilePath) Then
-            Dim BuildOrder As Object = File.ReadAllLines(BuildFilePath)
+            Dim BuildOrder As String() = File.ReadAllLines(BuildFilePath)
             Array.Sort(Scripts, New PriorizedFileInfoComparer(BuildOrder))
         Else
             Array.Sort(Scripts, New FileInfoComparer)
@@ -2498,7 +2498,7 @@ Public Class ProjectManager
         Dim strBatch As String = ""
         ' Counts every piece, including empty ones that are skipped, so "batch n/m" may never
         ' reach m.
-        Dim Lines As Int32 = Batchs.Length
+        Dim BatchCount As Int32 = Batchs.Length
         Dim Pos As Int32 = 0
 
         Dim aCmd As SqlCommand = Parent.Config.SqlCommand
@@ -2522,7 +2522,7 @@ Public Class ProjectManager
                     Else
                         .CommandText = strBatch
                         Pos += 1
-                        Parent.Log.WriteLine("batch " & Pos & "/" & Lines, ILogWriter.LineStyle.Proggress, -2, True)
+                        Parent.Log.WriteLine("batch " & Pos & "/" & BatchCount, ILogWriter.LineStyle.Proggress, -2, True)
                         Try
                             .ExecuteNonQuery()
                         Catch ex As Exception
@@ -2641,10 +2641,10 @@ Public Class ProjectManager
                 ' pTestResults, and ShowFiles redraws so the Result column shows them. Errors
                 ' while reading are ignored.
                 .CommandText = "select Class,TestCase,Result from tsqlt.TestResult"
-                Dim t As SqlDataReader = .ExecuteReader(CommandBehavior.CloseConnection)
+                Dim aReader As SqlDataReader = .ExecuteReader(CommandBehavior.CloseConnection)
 
-                While t.Read
-                    SetTestResult(t.GetString(0), t.GetString(1), t.GetString(2))
+                While aReader.Read
+                    SetTestResult(aReader.GetString(0), aReader.GetString(1), aReader.GetString(2))
                 End While
 
                 ShowFiles()
